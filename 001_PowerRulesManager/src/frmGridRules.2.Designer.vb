@@ -1,0 +1,55 @@
+Partial Class frmGridRules
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents C1CommandHolder1 As C1.Win.C1Command.C1CommandHolder
+    Friend WithEvents C1Ribbon1 As C1.Win.Ribbon.C1Ribbon
+    Friend WithEvents RibbonApplicationMenu1 As C1.Win.Ribbon.RibbonApplicationMenu
+    Friend WithEvents RibbonConfigToolBar1 As C1.Win.Ribbon.RibbonConfigToolBar
+    Friend WithEvents RibbonQat1 As C1.Win.Ribbon.RibbonQat
+    Friend WithEvents RibbonTab1 As C1.Win.Ribbon.RibbonTab
+    Friend WithEvents RibbonGroupSearch As C1.Win.Ribbon.RibbonGroup
+    Friend WithEvents RibbonTextBoxFind As C1.Win.Ribbon.RibbonTextBox
+    Friend WithEvents RibbonButtonFindNext As C1.Win.Ribbon.RibbonButton
+    Friend WithEvents RibbonGroupOperations As C1.Win.Ribbon.RibbonGroup
+    Friend WithEvents RibbonButtonSave As C1.Win.Ribbon.RibbonButton
+    Friend WithEvents RibbonGroupEdit As C1.Win.Ribbon.RibbonGroup
+    Friend WithEvents RibbonButtonDelete As C1.Win.Ribbon.RibbonButton
+    Friend WithEvents RibbonButtonPrint As C1.Win.Ribbon.RibbonButton
+    Friend WithEvents statusBar1 As C1.Win.Ribbon.C1StatusBar
+    Friend WithEvents RibbonSeparator1 As C1.Win.Ribbon.RibbonSeparator
+    Friend WithEvents lblMailbox As C1.Win.Ribbon.RibbonLabel
+    Friend WithEvents RibbonSeparator2 As C1.Win.Ribbon.RibbonSeparator
+    Friend WithEvents lblRuleCount As C1.Win.Ribbon.RibbonLabel
+    Friend WithEvents RibbonButtonClose As C1.Win.Ribbon.RibbonButton
+    Friend WithEvents lblStatus As C1.Win.Ribbon.RibbonLabel
+    Friend WithEvents SaveFileDialog1 As System.Windows.Forms.SaveFileDialog
+    Friend WithEvents RibbonButtonEdit As C1.Win.Ribbon.RibbonButton
+    Friend WithEvents RibbonTab2 As C1.Win.Ribbon.RibbonTab
+    Friend WithEvents RibbonButtonAdd As C1.Win.Ribbon.RibbonButton
+    Friend WithEvents RibbonGroupEdit11 As C1.Win.Ribbon.RibbonGroup
+    Friend WithEvents RibbonToggleButtonViewByFolders As C1.Win.Ribbon.RibbonToggleButton
+    Friend WithEvents RibbonGroupEdit1 As C1.Win.Ribbon.RibbonGroup
+    Friend WithEvents RibbonButtonValidateRuleNames As C1.Win.Ribbon.RibbonButton
+    Friend WithEvents RibbonButtonValidateDuplicates As C1.Win.Ribbon.RibbonButton
+    Friend WithEvents RibbonButtonValidateStopActions As C1.Win.Ribbon.RibbonButton
+    Friend WithEvents RibbonButtonValidateFoldersAndContacts As C1.Win.Ribbon.RibbonButton
+    Friend WithEvents RibbonGroupOperations1 As C1.Win.Ribbon.RibbonGroup
+    Friend WithEvents RibbonButtonExecuteAllRules As C1.Win.Ribbon.RibbonButton
+    Friend WithEvents RibbonButtonExecuteSelectedRules As C1.Win.Ribbon.RibbonButton
+    Friend WithEvents RibbonToggleButtonViewByContacts As C1.Win.Ribbon.RibbonToggleButton
+    Friend WithEvents RibbonButtonValidateClear As C1.Win.Ribbon.RibbonButton
+    Friend WithEvents RibbonGroupEdit2 As C1.Win.Ribbon.RibbonGroup
+    Friend WithEvents RibbonButtonMoveUp As C1.Win.Ribbon.RibbonButton
+    Friend WithEvents RibbonButtonMoveDown As C1.Win.Ribbon.RibbonButton
+    Friend WithEvents RibbonButtonSetExecutionOrder As C1.Win.Ribbon.RibbonButton
+    Friend WithEvents RibbonGroupOperations11 As C1.Win.Ribbon.RibbonGroup
+    Friend WithEvents RibbonButtonBackup As C1.Win.Ribbon.RibbonButton
+    Friend WithEvents RibbonButtonRestore As C1.Win.Ribbon.RibbonButton
+    Friend WithEvents RibbonButtonValidateConsolidation As C1.Win.Ribbon.RibbonButton
+    Friend WithEvents OpenFileDialog1 As System.Windows.Forms.OpenFileDialog
+    Friend WithEvents RibbonGroupEdit111 As C1.Win.Ribbon.RibbonGroup
+    Friend WithEvents RibbonButtonHelp As C1.Win.Ribbon.RibbonButton
+    Private WithEvents C1SizerLight1 As C1.Win.C1Sizer.C1SizerLight
+    Friend WithEvents RibbonButtonSaveAll As C1.Win.Ribbon.RibbonButton
+    Friend WithEvents RibbonButtonReplace As C1.Win.Ribbon.RibbonButton
+End Class
