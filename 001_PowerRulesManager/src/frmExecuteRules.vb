@@ -301,22 +301,22 @@ PROC_ERR:
             flags = OlRuleExecuteOption.olRuleExecuteAllMessages
 
         ElseIf cboRunRulesOn.Text = "Unread Messages" Then
-            flags = OlRuleExecuteOption.olRuleExecuteOnlyUnreadMessages
+            flags = OlRuleExecuteOption.olRuleExecuteUnreadMessages
 
         ElseIf cboRunRulesOn.Text = "Read Messages" Then
-            flags = OlRuleExecuteOption.olRuleExecuteOnlyReadMessages
+            flags = OlRuleExecuteOption.olRuleExecuteReadMessages
 
         End If
 
         If (grdRules.RowSel > 0) And Not m_executeAll Then
 
-            ' Outlook's Rules collection is indexed from 1 and grid row 0 is not a rule, so the
-            ' selected row number is used directly as the rule index.
-            myRule = m_olRules(grdRules.RowSel)
+            ' As in the execute-all path, the rule index comes from the order column of the
+            ' selected row, not from the row number, so a re-sorted grid runs the row's own rule.
+            myRule = m_olRules(CType(grdRules(grdRules.RowSel, m_colOrder), Integer))
             cPwrRules = New PowerRulesManagerShared.CPowerRule(myRule)
             If cPwrRules.Enabled Then
                 PowerRulesManagerShared.GlobalShared.WriteToLog("ExecuteRuleOnFolder", "Executing rule " & cPwrRules.Name & "; " & cPwrRules.ConditionsAsText & " Then " & cPwrRules.ActionsAsText & cPwrRules.ExceptionsAsText)
-                cPwrRules.Execute(True, myFolder, blnShowProgress, flags)
+                cPwrRules.Execute(blnShowProgress, myFolder, blnApplyToSubFolders, flags)
             End If
             ' A single-rule run leaves the inner bar at its minimum.
             ProgressBar2.Value = ProgressBar2.Minimum
@@ -347,7 +347,7 @@ PROC_ERR:
                         cPwrRules = New PowerRulesManagerShared.CPowerRule(myRule)
                         If cPwrRules.Enabled Then
                             PowerRulesManagerShared.GlobalShared.WriteToLog("ExecuteRuleOnFolder", "Executing rule " & cPwrRules.Name & "; " & cPwrRules.ConditionsAsText & " Then " & cPwrRules.ActionsAsText & cPwrRules.ExceptionsAsText)
-                            cPwrRules.Execute(True, myFolder, blnShowProgress, flags)
+                            cPwrRules.Execute(blnShowProgress, myFolder, blnApplyToSubFolders, flags)
                         End If
                         cPwrRules = Nothing
                         myRule = Nothing

@@ -190,6 +190,30 @@ procError:
 
     End Sub
 
+    ''' <summary>
+    ''' Lays grdRules out between the ribbon and the status bar, as Load does. Nothing is done
+    ''' while minimized, where the height would go negative.
+    ''' </summary>
+    Private Sub frmGridRules_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
+        If Me.WindowState = FormWindowState.Minimized Then Exit Sub
+        grdRules.Top = C1Ribbon1.Bottom
+        grdRules.Height = statusBar1.Top - grdRules.Top
+        grdRules.Left = C1Ribbon1.Left
+        grdRules.Width = C1Ribbon1.Width
+    End Sub
+
+    ''' <summary>
+    ''' The registry setting is read once per form and cached. A missing value counts as "True".
+    ''' When it is false, every resize request is cancelled.
+    ''' </summary>
+    Private Sub C1SizerLight1_ResizingControl(ByVal sender As Object, ByVal e As C1.Win.C1Sizer.C1SizerLightEventArgs) Handles C1SizerLight1.ResizingControl
+        If m_resizingControlEnabledInitialized = False Then
+            m_resizingControlEnabled = CBool(GetSetting(CYSUtil.YSUtil_GetAppTitle(), "PowerRulesManager", PowerRulesManagerShared.GlobalShared.m_prefResizingControlEnabled, "True"))
+            m_resizingControlEnabledInitialized = True
+        End If
+        e.Cancel = Not m_resizingControlEnabled
+    End Sub
+
 #End Region
 
 End Class

@@ -84,6 +84,13 @@ Partial Public Class frmGridRules
 
     End Sub
 
+    Private Sub grdRules_Click(sender As Object, e As EventArgs) Handles grdRules.Click
+
+        ' A click changes the selected rows, as AfterSelChange and Ctrl+A do.
+        UpdateSingleRowCommandButtons()
+
+    End Sub
+
     Private Sub UpdateSingleRowCommandButtons()
 
         ' The flag stops re-entry while the selection is being read, and AfterSelChange checks the
@@ -336,7 +343,7 @@ ErrorHandler:
 
     End Sub
 
-    Private Sub SortByOrder()
+    Private Sub SetExecutionOrder()
 
         ' This function does all the work of putting the column ordering
         ' in the correct execution order position
@@ -361,15 +368,17 @@ ErrorHandler:
             rule = Nothing
             row = Nothing
         Next
+        SaveRules(False)
 
         Exit Sub
 
 ErrorHandler:
-        YSUtil_MsgBox("Error occurred at line " & breakPt & ".  Reason: " & Err.Description, ,"PowerRulesManager.SortByOrder")
+        YSUtil_MsgBox("Error occurred at line " & breakPt & ".  Reason: " & Err.Description, ,"PowerRulesManager.SetExecutionOrder")
         ' ruleIndex identifies the grid row whose rule failed to update.
-        YSUtil_MsgBox("More information => ruleIndex: " & ruleIndex, ,"PowerRulesManager.SortByOrder")
+        YSUtil_MsgBox("More information => ruleIndex: " & ruleIndex, ,"PowerRulesManager.SetExecutionOrder")
     End Sub
 
+    Delegate Sub SetStatusTextCallback(ByVal text As String)
     Private Sub SetStatusText(ByVal theStatusMessage As String)
 
         ' Class to allow cross thread manipulation of Text property
@@ -389,6 +398,7 @@ ErrorHandler:
 
     End Sub
 
+    Delegate Sub SetRuleCountTextCallback(ByVal text As String)
     Private Sub SetRuleCountText(ByVal theRuleCountMessage As String)
 
         ' Class to allow cross thread manipulation of Text property
@@ -507,7 +517,7 @@ ErrorHandler:
         SaveGridColumnWidthsAndSort()
 
         ' The grid order is pushed into Outlook's execution order before the rules are reloaded.
-        SortByOrder()
+        SetExecutionOrder()
 
         SetStatusText("Status: Updating")
 

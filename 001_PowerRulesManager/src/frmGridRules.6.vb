@@ -333,6 +333,32 @@ ErrHandler:
         SaveAs = ""
         MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxStyle.OkOnly, "PowerRulesManager.SaveAs")
     End Function
+
+    ''' <summary>
+    ''' Save As: the grid's rows go to the chosen file as text, comma-delimited for CSV and
+    ''' tab-delimited for TXT and XLS.
+    ''' </summary>
+    Private Sub RibbonButtonSave_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles RibbonButtonSave.Click
+        On Error GoTo ErrHandler
+
+        Dim outFilePath As String = SaveAs(YSUtil_GetUserDefaultFolder(False) & "Rules.txt")
+        If outFilePath = "" Then Exit Sub
+        Dim delimiter As String = IIf(System.IO.Path.GetExtension(outFilePath) = ".csv", ",", vbTab)
+        Using outFile As New System.IO.StreamWriter(outFilePath)
+            For rowIndex As Integer = 0 To grdRules.Rows.Count - 1
+                Dim cells As New List(Of String)
+                For colIndex As Integer = 0 To grdRules.Cols.Count - 1
+                    cells.Add(If(grdRules(rowIndex, colIndex) Is Nothing, " ", grdRules(rowIndex, colIndex).ToString))
+                Next colIndex
+                outFile.WriteLine(String.Join(delimiter, cells))
+            Next rowIndex
+        End Using
+
+        Exit Sub
+
+ErrHandler:
+        YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, "PowerRulesManager.RibbonButtonSave")
+    End Sub
 #End Region
 
 #Region "Validations"
@@ -588,7 +614,7 @@ ErrHandler:
         ElseIf m_ruleViolatorsType = 4 Then
             'Consolidate rules
             For idex = m_ruleViolators.Count - 1 To 0 Step -1
-                SetStatusText("Consolidating rule " & (m_ruleViolators.Count - idex) + 1 & " of " & m_ruleViolators.Count)
+                SetStatusText("Consolidating rule " & (m_ruleViolators.Count - idex) & " of " & m_ruleViolators.Count)
                 violator = m_ruleViolators(idex)
                 rule = m_olRules(violator.Row)
                 rule2Delete = m_olRules(violator.OtherRule)

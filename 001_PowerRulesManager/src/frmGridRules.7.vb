@@ -652,7 +652,7 @@ CatchException:
                 currentLineNumber = 12
                 ' Releases each rule's COM reference inside the loop so rule objects are not held
                 ' for the whole backup.
-                Runtime.InteropServices.Marshal.ReleaseComObject(olRule)
+                If Runtime.InteropServices.Marshal.IsComObject(olRule) Then Runtime.InteropServices.Marshal.ReleaseComObject(olRule)
             End If
             olRule = Nothing
         Next rulePosition

@@ -727,16 +727,6 @@ EH:
         ShowHelpFile(sPathName)
 
     End Sub
-    ''' <summary>
-    ''' The ANSI entry point is used, so the strings are passed as ANSI.
-    ''' </summary>
-    Private Declare Function ShellExecute Lib "shell32.dll" Alias "ShellExecuteA" ( _
-                                    ByVal hwnd As Integer, _
-                                    ByVal lpOperation As String, _
-                                    ByVal lpFile As String, _
-                                    ByVal lpParameters As String, _
-                                    ByVal lpDirectory As String, _
-                                    ByVal nShowCmd As Integer) As Integer
     Private Sub ShowHelpFile(ByRef pathName As String)
         On Error GoTo EH1
         ' A window handle and show command of 0 are passed, and the file opens in its default

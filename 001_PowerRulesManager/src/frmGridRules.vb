@@ -175,6 +175,7 @@ Partial Public Class frmGridRules
 
 #Region "Public events"
 
+    Public Delegate Sub ReloadEventHandler(ByVal sender As Object, ByVal e As EventArgs)
     Public Event Reload As ReloadEventHandler
 
 #End Region

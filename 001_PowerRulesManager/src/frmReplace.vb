@@ -9,7 +9,7 @@ Imports Outlook = Microsoft.Office.Interop.Outlook
 ''' </summary>
 Public Class frmReplace
     Inherits System.Windows.Forms.Form
-    Private Const m_colOrder = 0
+    Private Const m_colOrder = 1
     Private m_olApp As Outlook.Application
     Private m_olRules As Outlook.Rules
 
@@ -217,8 +217,8 @@ Error_Handler:
             If row.Selected Then
                 NumSelectedRules = NumSelectedRules + 1
                 LineNumber = 8
-                ' Column 0 holds the rule's position in m_olRules, which Outlook indexes from 1.
-                RuleIndex = row.Item(0)
+                ' The Order column holds the rule's position in m_olRules, which Outlook indexes from 1.
+                RuleIndex = row.Item(m_colOrder)
                 LineNumber = 10
                 On Error Resume Next
                 rule = m_olRules.Item(RuleIndex)

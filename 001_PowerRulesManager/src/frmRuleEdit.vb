@@ -1,6 +1,6 @@
 Imports Microsoft.Office.Interop
 Imports Microsoft.Office.Interop.Outlook
-Imports PowerRulesManager.PowerRulesManagerShared.CPowerRule
+Imports PowerRulesManager.PowerRulesManagerShared
 Imports PowerRulesManager.PowerRulesManagerShared.GlobalShared
 Imports ElnetoShared.CYSUtil
 Imports System.IO

@@ -11,7 +11,7 @@ Imports Outlook = Microsoft.Office.Interop.Outlook
 
 Namespace PowerRulesManagerShared
 Partial Public Class CPowerRule
-    Inherits Outlook.Rule
+    Implements Outlook.Rule
 
 #Region "Exception"
     ''' <summary>

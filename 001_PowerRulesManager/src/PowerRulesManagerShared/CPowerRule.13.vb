@@ -203,20 +203,20 @@ PROC_ERR:
 
 			On Error GoTo PROC_ERR
 
-			FetchMarkInterval = OlMarkInterval.olMarkIntervalNextWeek
+			FetchMarkInterval = OlMarkInterval.olMarkNextWeek
 
-			If markIntervalName = OlMarkInterval.olMarkIntervalNoDate.ToString Then
-				Return OlMarkInterval.olMarkIntervalNoDate
-			ElseIf markIntervalName = OlMarkInterval.olMarkIntervalThisWeek.ToString Then
-				Return OlMarkInterval.olMarkIntervalThisWeek
-			ElseIf markIntervalName = OlMarkInterval.olMarkIntervalToday.ToString Then
-				Return OlMarkInterval.olMarkIntervalToday
-			ElseIf markIntervalName = OlMarkInterval.olMarkIntervalTomorrow.ToString Then
-				Return OlMarkInterval.olMarkIntervalTomorrow
+			If markIntervalName = OlMarkInterval.olMarkNoDate.ToString Then
+				Return OlMarkInterval.olMarkNoDate
+			ElseIf markIntervalName = OlMarkInterval.olMarkThisWeek.ToString Then
+				Return OlMarkInterval.olMarkThisWeek
+			ElseIf markIntervalName = OlMarkInterval.olMarkToday.ToString Then
+				Return OlMarkInterval.olMarkToday
+			ElseIf markIntervalName = OlMarkInterval.olMarkTomorrow.ToString Then
+				Return OlMarkInterval.olMarkTomorrow
 			ElseIf markIntervalName = "complete" Or markIntervalName = "Complete" Then
-				Return OlMarkInterval.olMarkIntervalComplete
+				Return OlMarkInterval.olMarkComplete
 			Else
-				Return OlMarkInterval.olMarkIntervalNextWeek
+				Return OlMarkInterval.olMarkNextWeek
 			End If
 
 PROC_ERR:
@@ -227,17 +227,17 @@ PROC_ERR:
 
 			Dim retObj As String = "Next week"
 
-			If markInterval = OlMarkInterval.olMarkIntervalNextWeek Then
+			If markInterval = OlMarkInterval.olMarkNextWeek Then
 				retObj = "Next week"
-			ElseIf markInterval = OlMarkInterval.olMarkIntervalNoDate Then
+			ElseIf markInterval = OlMarkInterval.olMarkNoDate Then
 				retObj = "No date"
-			ElseIf markInterval = OlMarkInterval.olMarkIntervalThisWeek Then
+			ElseIf markInterval = OlMarkInterval.olMarkThisWeek Then
 				retObj = "This week"
-			ElseIf markInterval = OlMarkInterval.olMarkIntervalToday Then
+			ElseIf markInterval = OlMarkInterval.olMarkToday Then
 				retObj = "Today"
-			ElseIf markInterval = OlMarkInterval.olMarkIntervalTomorrow Then
+			ElseIf markInterval = OlMarkInterval.olMarkTomorrow Then
 				retObj = "Tomorrow"
-			ElseIf markInterval = CType(9, OlMarkInterval) Or markInterval = OlMarkInterval.olMarkIntervalComplete Then
+			ElseIf markInterval = CType(9, OlMarkInterval) Or markInterval = OlMarkInterval.olMarkComplete Then
 				retObj = "Complete"
 			End If
 

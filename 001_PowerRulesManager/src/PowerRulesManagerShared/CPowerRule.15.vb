@@ -719,13 +719,13 @@ Namespace PowerRulesManagerShared
 
                                 olRuleActionNotifyRead = Nothing
 
-                            Case Microsoft.Office.Interop.Outlook.OlRuleActionType.olRuleActionPlayASound
+                            Case Microsoft.Office.Interop.Outlook.OlRuleActionType.olRuleActionPlaySound
                                 olRuleActionPlaySound = .PlaySound
                                 olType = olRuleActionPlaySound.ActionType
                                 If olRuleActionPlaySound.Enabled Or allActionsWanted Then
                                     If m_olRule.RuleType = OlRuleType.olRuleReceive Then
                                         'Store this in the allowable actions.
-                                        m_allowableActions.Add(Microsoft.Office.Interop.Outlook.OlRuleActionType.olRuleActionPlayASound)
+                                        m_allowableActions.Add(Microsoft.Office.Interop.Outlook.OlRuleActionType.olRuleActionPlaySound)
                                         rtfExRuleAsText.SelectedText = "play the sound at "
 
                                         ' In VB a comparison with "" is also true for Nothing, so

@@ -177,7 +177,7 @@ CATCH_EXCEPTION:
             thisException = thisExceptions.Item(i)
             ' we're only interested in exceptions that are enabled
             If thisException.Enabled Then
-                thisOlExceptionType = thisException.ExceptionType
+                thisOlExceptionType = thisException.ConditionType
                 listOfEnabledExceptions.Add(thisOlExceptionType)
             End If
         Next

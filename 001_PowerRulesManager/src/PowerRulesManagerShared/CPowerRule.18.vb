@@ -74,7 +74,7 @@ Partial Public Class CPowerRule
     ElseIf exceptionToEnable = Outlook.OlRuleConditionType.olConditionSizeRange Then
     ElseIf exceptionToEnable = Outlook.OlRuleConditionType.olConditionSubject Then
       m_olRule.Exceptions.Subject.Enabled = True
-    ElseIf exceptionToEnable = Outlook.OlRuleConditionType.olConditionToMe Then
+    ElseIf exceptionToEnable = Outlook.OlRuleConditionType.olConditionTo Then
       m_olRule.Exceptions.ToMe.Enabled = True
     ElseIf exceptionToEnable = Outlook.OlRuleConditionType.olConditionToOrCc Then
       m_olRule.Exceptions.ToOrCc.Enabled = True
@@ -195,7 +195,7 @@ ErrorHandler:
     ElseIf conditionToDisable = Outlook.OlRuleConditionType.olConditionSizeRange Then
     ElseIf conditionToDisable = Outlook.OlRuleConditionType.olConditionSubject Then
       m_olRule.Conditions.Subject.Enabled = False
-    ElseIf conditionToDisable = Outlook.OlRuleConditionType.olConditionToMe Then
+    ElseIf conditionToDisable = Outlook.OlRuleConditionType.olConditionTo Then
       m_olRule.Conditions.ToMe.Enabled = False
     ElseIf conditionToDisable = Outlook.OlRuleConditionType.olConditionToOrCc Then
       m_olRule.Conditions.ToOrCc.Enabled = False
@@ -227,7 +227,7 @@ ErrorHandler:
       m_olRule.Actions.DesktopAlert.Enabled = False
     ElseIf actionToDisable = Outlook.OlRuleActionType.olRuleActionFlagClear Then
     ElseIf actionToDisable = Outlook.OlRuleActionType.olRuleActionFlagColor Then
-    ElseIf actionToDisable = Outlook.OlRuleActionType.olRuleActionFlagForActionIn Then
+    ElseIf actionToDisable = Outlook.OlRuleActionType.olRuleActionFlagForActionInDays Then
     ElseIf actionToDisable = Outlook.OlRuleActionType.olRuleActionForward Then
       m_olRule.Actions.Forward.Enabled = False
     ElseIf actionToDisable = Outlook.OlRuleActionType.olRuleActionForwardAsAttachment Then

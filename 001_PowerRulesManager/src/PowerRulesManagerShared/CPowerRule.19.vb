@@ -88,7 +88,7 @@ Namespace PowerRulesManagerShared
                 Case OlRuleConditionType.olConditionSenderAddress
                     m_olRule.Exceptions.SenderAddress.Enabled = False
 
-                Case OlRuleConditionType.olConditionSenderInAddressList
+                Case OlRuleConditionType.olConditionSenderInAddressBook
                     m_olRule.Exceptions.SenderInAddressList.Enabled = False
 
                 Case OlRuleConditionType.olConditionSensitivity
@@ -103,7 +103,7 @@ Namespace PowerRulesManagerShared
                 Case OlRuleConditionType.olConditionSubject
                     m_olRule.Exceptions.Subject.Enabled = False
 
-                Case OlRuleConditionType.olConditionToMe
+                Case OlRuleConditionType.olConditionTo
                     m_olRule.Exceptions.ToMe.Enabled = False
 
                 Case OlRuleConditionType.olConditionToOrCc

@@ -164,12 +164,12 @@ Partial Public Class CPowerRule
                             End If
                         ElseIf theGivenCondition.ConditionType = Outlook.OlRuleConditionType.olConditionSenderInAddressBook Then
                             ' When the target rule already has an address list, only the names of
-                            ' the item(0) entries are compared. On a match only Enabled is set, so
+                            ' the two lists are compared. On a match only Enabled is set, so
                             ' the target's list is kept rather than replaced.
                             If Not theOriginalConditions.SenderInAddressList.AddressList Is Nothing Then
                                 ' mimics code inside: HrSameAddressListConditionOneDeep
-                                theOriginalOneAddressList = theOriginalConditions.SenderInAddressList.AddressList.item(0)
-                                theGivenOneAddressList = theGivenConditions.SenderInAddressList.AddressList.item(0)
+                                theOriginalOneAddressList = theOriginalConditions.SenderInAddressList.AddressList
+                                theGivenOneAddressList = theGivenConditions.SenderInAddressList.AddressList
                                 ' Option Compare Text makes this name comparison case-insensitive,
                                 ' so lists whose names differ only in case count as the same. Any
                                 ' other difference fails the whole merge.

@@ -8,7 +8,7 @@ Imports ElnetoShared
 Namespace PowerRulesManagerShared
 
 Partial Public Class CPowerRule
-    Inherits Outlook.Rule
+    Implements Outlook.Rule
 
     ''' <summary>
     ''' This reads m_olRule, not the inherited Rule members. As a side effect it adds the SMTP

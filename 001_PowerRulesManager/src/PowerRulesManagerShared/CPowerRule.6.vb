@@ -319,9 +319,11 @@ Namespace PowerRulesManagerShared
                             sXML2 = "  <ConditionFromRSSFeed Enabled=""True"">"
                             sXML3 = sXML3 & vbNewLine & sXML2
 
-                            ' The feed value is passed through CObj and ToString before encoding.
-                            sXML2 = "    <ConditionFromRSSFeedData>" & XMLEncode(CObj(oRuleFromRSSFeed.FromRssFeed).ToString()) & "</ConditionFromRSSFeedData>"
-                            sXML3 = sXML3 & vbNewLine & sXML2
+                            sArray = oRuleFromRSSFeed.FromRssFeed
+                            For j = 0 To sArray.Length - 1
+                                sXML2 = "    <ConditionFromRSSFeedData" & j & "><![CDATA[" & XMLEncode(sArray(j)) & "]]></ConditionFromRSSFeedData" & j & ">"
+                                sXML3 = sXML3 & vbNewLine & sXML2
+                            Next
 
                             sXML2 = "  </ConditionFromRSSFeed>"
                             sXML3 = sXML3 & vbNewLine & sXML2
@@ -606,7 +608,7 @@ Namespace PowerRulesManagerShared
 
                         oRuleSubject = Nothing
 
-                    ElseIf oRuleCondition.ConditionType = Outlook.OlRuleConditionType.olConditionToMe Then
+                    ElseIf oRuleCondition.ConditionType = Outlook.OlRuleConditionType.olConditionTo Then
                         conditionCounter = 320               ' DEBUG ONLY
                         ' Messages that are sent to the recipient’s name.
                         oRuleToMe = oRuleConditions.ToMe

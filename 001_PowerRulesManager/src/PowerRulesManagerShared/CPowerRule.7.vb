@@ -85,7 +85,7 @@ Partial Public Class CPowerRule
                         l_sXMLCollection &= vbCrLf & sData
                      End If
                   End With
-               ElseIf (l_olAction.ActionType = OlRuleActionType.olRuleActionCc) Then     '27
+               ElseIf (l_olAction.ActionType = OlRuleActionType.olRuleActionCcMessage) Then     '27
                   With .CC
                      If (.Enabled) Then
                         sData = "  <ActionCCMessage Enabled=""True"">"

@@ -126,8 +126,11 @@ Partial Public Class CPowerRule
                             If vExceptions.Category.Enabled Then
                                 vXMLTemp = "  <ExceptionCategories Enabled=""True"">"
                                 vXML &= vbNewLine & vXMLTemp
-                                vXMLTemp = "    <ExceptionCategoriesData>" & XMLEncode(CType(vExceptions.Category.Categories, String)) & "</ExceptionCategoriesData>"
-                                vXML &= vbNewLine & vXMLTemp
+                                vArrProps = vExceptions.Category.Categories
+                                For x = 0 To vArrProps.Length - 1
+                                    vXMLTemp = "    <ExceptionCategoriesData" & x & "><![CDATA[" & XMLEncode(vArrProps(x)) & "]]></ExceptionCategoriesData" & x & ">"
+                                    vXML &= vbNewLine & vXMLTemp
+                                Next
                                 vXMLTemp = "  </ExceptionCategories>"
                                 vXML &= vbNewLine & vXMLTemp
                             End If
@@ -158,8 +161,11 @@ Partial Public Class CPowerRule
                             If vExceptions.FormName.Enabled Then
                                 vXMLTemp = "  <ExceptionFormName Enabled=""True"">"
                                 vXML &= vbNewLine & vXMLTemp
-                                vXMLTemp = "    <ExceptionFormNameData>" & XMLEncode(CType(vExceptions.FormName.FormName, String)) & "</ExceptionFormNameData>"
-                                vXML &= vbNewLine & vXMLTemp
+                                vArrProps = vExceptions.FormName.FormName
+                                For x = 0 To vArrProps.Length - 1
+                                    vXMLTemp = "    <ExceptionFormNameData" & x & "><![CDATA[" & XMLEncode(vArrProps(x)) & "]]></ExceptionFormNameData" & x & ">"
+                                    vXML &= vbNewLine & vXMLTemp
+                                Next
                                 vXMLTemp = "  </ExceptionFormName>"
                                 vXML &= vbNewLine & vXMLTemp
                             End If
@@ -199,8 +205,11 @@ Partial Public Class CPowerRule
                             If vExceptions.FromRssFeed.Enabled Then
                                 vXMLTemp = "  <ExceptionFromRSSFeed Enabled=""True"">"
                                 vXML &= vbNewLine & vXMLTemp
-                                vXMLTemp = "    <ExceptionFromRSSFeedData>" & XMLEncode(vExceptions.FromRssFeed.FromRssFeed.ToString()) & "</ExceptionFromRSSFeedData>"
-                                vXML &= vbNewLine & vXMLTemp
+                                vArrProps = vExceptions.FromRssFeed.FromRssFeed
+                                For x = 0 To vArrProps.Length - 1
+                                    vXMLTemp = "    <ExceptionFromRSSFeedData" & x & "><![CDATA[" & XMLEncode(vArrProps(x)) & "]]></ExceptionFromRSSFeedData" & x & ">"
+                                    vXML &= vbNewLine & vXMLTemp
+                                Next
                                 vXMLTemp = "  </ExceptionFromRSSFeed>"
                                 vXML &= vbNewLine & vXMLTemp
                             End If

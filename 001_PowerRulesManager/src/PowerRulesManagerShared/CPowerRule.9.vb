@@ -145,7 +145,7 @@ Namespace PowerRulesManagerShared
                 ElseIf childNode.Name = "ConditionCC" Then
                     conditionValue = childNode.Attributes(0).InnerText
                     If conditionValue = "True" Then
-                        olRule.Conditions.MeetingInviteOrUpdate.Enabled = True
+                        olRule.Conditions.CC.Enabled = True
                     End If
 
                 ElseIf childNode.Name = "ConditionDateRange" Then
