@@ -7,6 +7,8 @@ dotnet build PowerRulesManager.sln -v q -nologo
 dotnet build tests/PowerRulesManager.Tests/PowerRulesManager.Tests.vbproj -v q -nologo
 runner=$(ls -d "${NUGET_PACKAGES:-$HOME/.nuget/packages}"/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
 out=$(mktemp)
+# Each run starts with its own home: settings, saved rules, logs and backups.
+export HOME=$(mktemp -d)
 set +e
 run_x mono "$runner" tests/PowerRulesManager.Tests/bin/Debug/net48/PowerRulesManager.Tests.dll -parallel none "$@" 2>&1 | tee "$out"
 rc=${PIPESTATUS[0]}

@@ -394,6 +394,7 @@ Namespace C1.Win.C1FlexGrid
             AddHandler m_view.SelectionChanged, AddressOf View_SelectionChanged
             AddHandler m_view.ColumnHeaderMouseClick, AddressOf View_ColumnHeaderMouseClick
             AddHandler m_view.ColumnWidthChanged, AddressOf View_ColumnWidthChanged
+            AddHandler m_view.HandleCreated, Sub(s, e) ShowSelection()
             AddHandler m_view.KeyDown, Sub(s, e) OnKeyDown(e)
             AddHandler m_view.KeyUp, Sub(s, e) OnKeyUp(e)
             AddHandler m_view.Click, Sub(s, e) OnClick(e)
@@ -838,6 +839,7 @@ Namespace C1.Win.C1FlexGrid
                 Dim c As Column = m_cols.List(i + m_cols.Fixed)
                 Dim vc As DataGridViewColumn = m_view.Columns(i)
                 vc.HeaderText = c.Caption
+                vc.ValueType = c.DataType
                 vc.Name = c.Name
                 vc.Visible = c.Visible
                 vc.Width = Math.Max(c.Width, 2)
@@ -883,7 +885,8 @@ Namespace C1.Win.C1FlexGrid
         End Sub
 
         Friend Sub ApplyRowHeight()
-            m_view.RowTemplate.Height = Math.Max(m_rows.DefaultSize, 4)
+            ' Mono's DataGridView leaves out text that does not fit a row, so rows keep room for one line.
+            m_view.RowTemplate.Height = Math.Max(m_rows.DefaultSize, m_view.Font.Height + 6)
         End Sub
 
         Private Sub View_CellValueNeeded(sender As Object, e As DataGridViewCellValueEventArgs)

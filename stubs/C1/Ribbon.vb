@@ -80,6 +80,7 @@ Namespace C1.Win.Ribbon
         Inherits RibbonItemBase
 
         Private ReadOnly m_box As New EntryBox()
+        Private ReadOnly m_host As New ToolStripControlHost(m_box) With {.AutoSize = False}
         Private m_label As String
 
         Public Event ChangeCommitted As EventHandler
@@ -110,10 +111,11 @@ Namespace C1.Win.Ribbon
 
         Public Property TextAreaWidth As Integer
             Get
-                Return m_box.Width
+                Return m_host.Width
             End Get
             Set(value As Integer)
                 m_box.Width = value
+                m_host.Size = New Size(value, m_box.Height)
             End Set
         End Property
 
@@ -128,7 +130,7 @@ Namespace C1.Win.Ribbon
         End Sub
 
         Protected Overrides Function CreateToolItems() As ToolStripItem()
-            Return {New ToolStripLabel(), New ToolStripControlHost(m_box)}
+            Return {New ToolStripLabel(), m_host}
         End Function
 
         Protected Overrides Sub ShowContent(items As ToolStripItem(), image As Image)

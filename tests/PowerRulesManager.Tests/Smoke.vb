@@ -1,5 +1,0 @@
-Public Class Smoke
-    <Xunit.Fact> Public Sub Runs()
-        Xunit.Assert.True(True)
-    End Sub
-End Class
