@@ -394,7 +394,6 @@ Namespace C1.Win.C1FlexGrid
             AddHandler m_view.SelectionChanged, AddressOf View_SelectionChanged
             AddHandler m_view.ColumnHeaderMouseClick, AddressOf View_ColumnHeaderMouseClick
             AddHandler m_view.ColumnWidthChanged, AddressOf View_ColumnWidthChanged
-            AddHandler m_view.HandleCreated, Sub(s, e) ShowSelection()
             AddHandler m_view.KeyDown, Sub(s, e) OnKeyDown(e)
             AddHandler m_view.KeyUp, Sub(s, e) OnKeyUp(e)
             AddHandler m_view.Click, Sub(s, e) OnClick(e)

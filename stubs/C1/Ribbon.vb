@@ -1,6 +1,6 @@
 ' Replaces the ComponentOne Ribbon (namespace C1.Win.Ribbon) with WinForms controls: the ribbon is
-' a TabControl with one ToolStrip per tab, where each group is a run of ToolStrip items ended by a
-' separator; the status bar is a StatusStrip. Buttons, toggle buttons, text boxes, combo boxes and
+' a TabControl whose tab pages hold one ToolStrip per group (captioned with the group's text); the
+' status bar is a StatusStrip. Buttons, toggle buttons, text boxes, combo boxes and
 ' labels each show as ToolStrip items and raise the ribbon's events from them.
 Imports System.ComponentModel
 Imports C1StandIn
@@ -24,10 +24,7 @@ Namespace C1.Win.Ribbon
         End Sub
 
         Protected Overrides Function CreateToolItems() As ToolStripItem()
-            Dim button As New ToolStripButton() With {
-                .DisplayStyle = ToolStripItemDisplayStyle.ImageAndText,
-                .TextImageRelation = TextImageRelation.ImageAboveText,
-                .ImageScaling = ToolStripItemImageScaling.None}
+            Dim button As New ToolStripButton() With {.DisplayStyle = ToolStripItemDisplayStyle.ImageAndText}
             AddHandler button.Click, Sub(s, e) PerformClick()
             Return {button}
         End Function
@@ -61,10 +58,7 @@ Namespace C1.Win.Ribbon
         End Sub
 
         Protected Overrides Function CreateToolItems() As ToolStripItem()
-            Dim button As New ToolStripButton() With {
-                .DisplayStyle = ToolStripItemDisplayStyle.ImageAndText,
-                .TextImageRelation = TextImageRelation.ImageAboveText,
-                .ImageScaling = ToolStripItemImageScaling.None}
+            Dim button As New ToolStripButton() With {.DisplayStyle = ToolStripItemDisplayStyle.ImageAndText}
             AddHandler button.Click, Sub(s, e) PerformClick()
             Return {button}
         End Function
@@ -80,7 +74,7 @@ Namespace C1.Win.Ribbon
         Inherits RibbonItemBase
 
         Private ReadOnly m_box As New EntryBox()
-        Private ReadOnly m_host As New ToolStripControlHost(m_box) With {.AutoSize = False}
+        Private ReadOnly m_host As New FixedWidthHost(m_box)
         Private m_label As String
 
         Public Event ChangeCommitted As EventHandler
@@ -111,11 +105,11 @@ Namespace C1.Win.Ribbon
 
         Public Property TextAreaWidth As Integer
             Get
-                Return m_host.Width
+                Return m_host.FixedWidth
             End Get
             Set(value As Integer)
+                m_host.FixedWidth = value
                 m_box.Width = value
-                m_host.Size = New Size(value, m_box.Height)
             End Set
         End Property
 
@@ -239,16 +233,20 @@ Namespace C1.Win.Ribbon
         End Function
     End Class
 
-    ''' <summary>A group of items on a tab; its items are followed by a separator.</summary>
+    ''' <summary>A group of items on a tab: a ToolStrip starting with the group's caption.</summary>
     Public Class RibbonGroup
         Inherits Component
 
         Private ReadOnly m_items As New RibbonItemList()
-        Friend Tab As RibbonTab
-        Friend ReadOnly Separator As New ToolStripSeparator()
+        Private ReadOnly m_caption As New ToolStripLabel() With {.ForeColor = SystemColors.GrayText}
+        Friend ReadOnly Strip As New ToolStrip() With {
+            .Dock = DockStyle.None,
+            .GripStyle = ToolStripGripStyle.Hidden,
+            .Margin = New Padding(2)}
 
         Public Sub New()
-            m_items.Changed = Sub() Tab?.ShowItems()
+            m_items.Changed = AddressOf ShowItems
+            ShowItems()
         End Sub
 
         Public Property Name As String
@@ -257,10 +255,10 @@ Namespace C1.Win.Ribbon
 
         Public Property Text As String
             Get
-                Return Separator.ToolTipText
+                Return m_caption.Text
             End Get
             Set(value As String)
-                Separator.ToolTipText = value
+                m_caption.Text = value
             End Set
         End Property
 
@@ -269,9 +267,17 @@ Namespace C1.Win.Ribbon
                 Return m_items
             End Get
         End Property
+
+        Private Sub ShowItems()
+            Strip.Items.Clear()
+            Strip.Items.Add(m_caption)
+            For Each item As RibbonItemBase In m_items
+                Strip.Items.AddRange(item.ToolItems)
+            Next
+        End Sub
     End Class
 
-    ''' <summary>A ribbon tab: a TabPage holding a ToolStrip with the items of its groups.</summary>
+    ''' <summary>A ribbon tab: a TabPage whose groups flow left to right, wrapping when the tab is too narrow.</summary>
     Public Class RibbonTab
         Inherits Component
 
@@ -279,18 +285,15 @@ Namespace C1.Win.Ribbon
         Private m_visible As Boolean = True
         Friend Ribbon As C1Ribbon
         Friend ReadOnly Page As New TabPage()
-        Private ReadOnly m_strip As New ToolStrip() With {
-            .Dock = DockStyle.Fill,
-            .GripStyle = ToolStripGripStyle.Hidden,
-            .ImageScalingSize = New Size(32, 32)}
+        Private ReadOnly m_panel As New FlowLayoutPanel() With {.Dock = DockStyle.Fill, .AutoScroll = True}
 
         Public Sub New()
-            Page.Controls.Add(m_strip)
+            Page.Controls.Add(m_panel)
             m_groups.Changed = Sub()
+                                   m_panel.Controls.Clear()
                                    For Each g As RibbonGroup In m_groups
-                                       g.Tab = Me
+                                       m_panel.Controls.Add(g.Strip)
                                    Next
-                                   ShowItems()
                                End Sub
         End Sub
 
@@ -329,16 +332,6 @@ Namespace C1.Win.Ribbon
                 Return m_groups
             End Get
         End Property
-
-        Friend Sub ShowItems()
-            m_strip.Items.Clear()
-            For i As Integer = 0 To m_groups.Count - 1
-                For Each item As RibbonItemBase In m_groups(i).Items
-                    m_strip.Items.AddRange(item.ToolItems)
-                Next
-                If i < m_groups.Count - 1 Then m_strip.Items.Add(m_groups(i).Separator)
-            Next
-        End Sub
     End Class
 
     ' Parts of the ribbon frame the forms only name; the stand-in shows nothing for them.

@@ -178,4 +178,19 @@ Namespace C1StandIn
         End Function
     End Class
 
+    ''' <summary>Hosts a control in a ToolStrip at a set width (Mono's strip otherwise sizes a text box to nothing).</summary>
+    Friend Class FixedWidthHost
+        Inherits ToolStripControlHost
+
+        Friend FixedWidth As Integer = 100
+
+        Friend Sub New(control As Control)
+            MyBase.New(control)
+        End Sub
+
+        Public Overrides Function GetPreferredSize(constrainingSize As Size) As Size
+            Return New Size(FixedWidth, Control.PreferredSize.Height)
+        End Function
+    End Class
+
 End Namespace
