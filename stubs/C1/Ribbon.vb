@@ -419,8 +419,11 @@ Namespace C1.Win.Ribbon
         Private ReadOnly m_leftPaneItems As New RibbonItemList()
 
         Public Sub New()
+            ' Items are removed one by one: after Mono's Items.Clear a re-added combo box shows empty.
             m_leftPaneItems.Changed = Sub()
-                                          Items.Clear()
+                                          For i As Integer = Items.Count - 1 To 0 Step -1
+                                              Items.RemoveAt(i)
+                                          Next
                                           For Each item As RibbonItemBase In m_leftPaneItems
                                               Items.AddRange(item.ToolItems)
                                           Next
