@@ -74,9 +74,10 @@ Partial Public Class frmGridRules
             Select Case MsgBox("There are unsaved rules. Do you want to save them before exiting?", _
                     MsgBoxStyle.YesNoCancel, "Power Rules Manager")
                 Case MsgBoxResult.Cancel
-                    ' Cancelling keeps the window open but does not leave this handler, so the
-                    ' steps after End Select still run.
+                    ' Cancelling keeps the window open, so the steps below, which let go of the
+                    ' rules and the tips window, must not run.
                     eventArgs.Cancel = True
+                    Exit Sub
                 Case MsgBoxResult.Yes
                     ' The flag is raised only around the save call. Under Resume Next it is
                     ' cleared even if the save fails.
