@@ -178,8 +178,11 @@ Partial Public Class frmGridRules
         Dim backups As String
         If Not My.Computer.FileSystem.FileExists(backupFileName) Then
             'Create backup files if not passed today
+            ' The backup sorts the grid by Order; the sort the user chose is put back after it.
+            CaptureGridSort()
             backups = BackupRulesToXML(includeVST)
             WriteToXMLFile(backupFileName, backups, False)
+            ApplyGridSort()
         End If
 
         Exit Sub
