@@ -100,3 +100,119 @@ Public Class MailboxTests
     End Sub
 
 End Class
+
+''' <summary>Job 5: sorting, the folder and contact views, remembered widths and size.</summary>
+Public Class GridViewTests
+
+    <Fact> Public Sub HeaderSortIsRememberedAndReappliedAtTheNextOpen()
+        Dim grid As frmGridRules = OpenGrid("Beta", "Gamma", "Alpha")
+        ClickHeader(grid, 3)
+        Assert.Equal({"Alpha", "Beta", "Gamma"}, Column(grid, 3))
+        ClickHeader(grid, 3)
+        Assert.Equal({"Gamma", "Beta", "Alpha"}, Column(grid, 3))
+        Assert.Equal("3", Setting("SortColumn"))
+        Assert.Equal(CStr(CInt(C1.Win.C1FlexGrid.SortFlags.Descending)), Setting("SortFlags"))
+        grid.Close()
+        ' The same day, and the next day, when the open writes that day's backup first.
+        For Each nextDay As Boolean In {False, True}
+            If nextDay Then File.Delete(TodaysBackup())
+            grid = Reopen()
+            Assert.True({"Gamma", "Beta", "Alpha"}.SequenceEqual(Column(grid, 3)), "sort lost, next day: " & nextDay)
+            grid.Close()
+        Next
+    End Sub
+
+    <Fact> Public Sub ViewByFoldersAndByContactsShowTheirColumnsAndKeepThemOnReload()
+        Dim grid As frmGridRules = OpenGrid("Bills")
+        Assert.False(grid.grdRules.Cols(9).Visible)
+        Assert.False(grid.grdRules.Cols(11).Visible)
+        grid.RibbonToggleButtonViewByFolders.PerformClick()
+        grid.RibbonToggleButtonViewByContacts.PerformClick()
+        Assert.True(grid.grdRules.Cols(9).Visible And grid.grdRules.Cols(10).Visible And grid.grdRules.Cols(11).Visible)
+        Assert.Equal("Receipts", Column(grid, 9).Single())
+        grid.RibbonButtonRefresh.PerformClick()
+        Assert.True(grid.grdRules.Cols(9).Visible And grid.grdRules.Cols(10).Visible And grid.grdRules.Cols(11).Visible)
+        grid.RibbonToggleButtonViewByFolders.PerformClick()
+        Assert.False(grid.grdRules.Cols(9).Visible Or grid.grdRules.Cols(10).Visible)
+        Assert.True(grid.grdRules.Cols(11).Visible)
+        grid.Close()
+    End Sub
+
+    <Fact> Public Sub ColumnWidthsAndWindowSizeAreRememberedAtTheNextOpen()
+        Dim grid As frmGridRules = OpenGrid("Bills")
+        grid.grdRules.Cols(3).Width = 321
+        grid.grdRules.Cols(6).Width = 123
+        grid.Size = New Size(900, 640)
+        grid.Close()
+        Assert.Equal({"321", "123", "900", "640"}, {Setting("ColumnWidth3"), Setting("ColumnWidth6"), Setting("frmGridRules.Width"), Setting("frmGridRules.Height")})
+        grid = Reopen()
+        Assert.Equal(New Size(900, 640), grid.Size)
+        Assert.Equal({321, 123}, {grid.grdRules.Cols(3).Width, grid.grdRules.Cols(6).Width})
+        grid.Close()
+    End Sub
+
+End Class
+
+''' <summary>Job 10: Save All, Refresh, and closing with unsaved rules.</summary>
+Public Class SaveAllTests
+
+    ''' <summary>Moves the first rule down and sets that as the execution order: unsaved rules.</summary>
+    Private Shared Sub MoveFirstRuleDown(grid As frmGridRules)
+        grid.grdRules.Row = 1
+        grid.RibbonButtonMoveDown.PerformClick()
+        grid.RibbonButtonSetExecutionOrder.PerformClick()
+        Assert.True(grid.RibbonButtonSaveAll.Enabled)
+    End Sub
+
+    Private Shared Function SavedNames() As String()
+        Dim rules As Outlook.Rules = SavedRules()
+        Return Enumerable.Range(1, rules.Count).Select(Function(i) rules.Item(i)).OrderBy(Function(r) r.ExecutionOrder).Select(Function(r) r.Name).ToArray()
+    End Function
+
+    <Fact> Public Sub SaveAllSavesTheRulesAndRefreshReloadsThem()
+        Dim grid As frmGridRules = OpenGrid("First", "Second")
+        MoveFirstRuleDown(grid)
+        Assert.Equal({"First", "Second"}, SavedNames())
+        grid.RibbonButtonSaveAll.PerformClick()
+        Assert.Equal({"Second", "First"}, SavedNames())
+        Assert.False(grid.RibbonButtonSaveAll.Enabled)
+        Seed("Third")
+        grid.RibbonButtonRefresh.PerformClick()
+        Assert.Equal({"Second", "First", "Third"}, Column(grid, 3))
+        grid.Close()
+    End Sub
+
+    <Fact> Public Sub ClosingWithUnsavedRulesAsksYesSavesNoDropsCancelKeepsThemOpen()
+        Dim grid As frmGridRules = OpenGrid("First", "Second")
+        MoveFirstRuleDown(grid)
+        Using a = Answerer.Clicking("Cancel")
+            grid.Close()
+            Assert.Equal("Power Rules Manager: Yes No Cancel", a.Seen.Single())
+        End Using
+        Assert.True(grid.Visible)
+        ' Kept open, the rules can still be saved.
+        Using a = Answerer.Clicking("OK")
+            grid.RibbonButtonSaveAll.PerformClick()
+            Assert.Empty(a.Seen)
+        End Using
+        Assert.Equal({"Second", "First"}, SavedNames())
+        grid.Close()
+
+        grid = Reopen()
+        MoveFirstRuleDown(grid)
+        Using Answerer.Clicking("No")
+            grid.Close()
+        End Using
+        Assert.False(grid.Visible)
+        Assert.Equal({"Second", "First"}, SavedNames())
+
+        grid = Reopen()
+        MoveFirstRuleDown(grid)
+        Using Answerer.Clicking("Yes")
+            grid.Close()
+        End Using
+        Assert.False(grid.Visible)
+        Assert.Equal({"First", "Second"}, SavedNames())
+    End Sub
+
+End Class
