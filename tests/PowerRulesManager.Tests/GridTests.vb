@@ -216,3 +216,63 @@ Public Class SaveAllTests
     End Sub
 
 End Class
+
+''' <summary>Jobs 12, 13 and 18: Print, Save As and Help.</summary>
+Public Class OutputTests
+
+    Private Const Header As String = "Order,Enabled,Name,Runs On,Rule Applies When,Conditions,Actions,Exceptions,Short Folder Names,Long Folder Names,Contact"
+    Private Shared ReadOnly Bills() As String = {"1", "True", "Bills", "Server", "Message is received", "subject contains 'Bills'", "move the message to folder Receipts", "", "Receipts", "\\Mailbox - Pat Example\Inbox\Receipts", ""}
+
+    <Fact> Public Sub PrintWritesTheGridToACsvFile()
+        Dim grid As frmGridRules = OpenGrid("Bills")
+        Dim temp As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())
+        Directory.CreateDirectory(temp)
+        Dim oldTemp As String = Environment.GetEnvironmentVariable("TEMP")
+        Environment.SetEnvironmentVariable("TEMP", temp)
+        Try
+            ' Opening the CSV starts no program here (no desktop opener): the error it reports is answered.
+            Using Answerer.Clicking("OK")
+                grid.RibbonButtonPrint.PerformClick()
+            End Using
+            Dim csv As String = Directory.GetFiles(temp, "*.csv").Single()
+            Assert.Equal({"," & Header, " ," & String.Join(",", Bills)}, File.ReadAllLines(csv))
+        Finally
+            Environment.SetEnvironmentVariable("TEMP", oldTemp)
+            Directory.Delete(temp, True)
+        End Try
+        grid.Close()
+    End Sub
+
+    <Fact> Public Sub SaveAsWritesTheGridToTheChosenFileCsvWithCommasTxtWithTabs()
+        Dim grid As frmGridRules = OpenGrid("Bills")
+        For Each ext As String In {".csv", ".txt"}
+            Dim target As String = Path.Combine(CYSUtil.YSUtil_GetUserDefaultFolder(False), "Rules list" & ext)
+            Using New Answerer(Sub(f)
+                                   Dim nameBox As ComboBox = Answerer.AllControls(f).OfType(Of ComboBox).Single(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown)
+                                   nameBox.Text = target
+                                   Answerer.Click(f, "Save")
+                               End Sub)
+                grid.RibbonButtonSave.PerformClick()
+            End Using
+            Dim d As String = If(ext = ".csv", ",", vbTab)
+            Assert.Equal({d & Header.Replace(",", d), " " & d & String.Join(d, Bills)}, File.ReadAllLines(target))
+        Next
+        Assert.Equal(CYSUtil.YSUtil_GetUserDefaultFolder(False).TrimEnd("/"c), Setting("SaveAsMRUPath").TrimEnd("/"c))
+        grid.Close()
+    End Sub
+
+    ''' <summary>shell32 is not to be had here: Help reports that it cannot open the PDF and the grid goes on.</summary>
+    <Fact> Public Sub HelpReportsThatThePdfCannotBeOpenedAndTheGridGoesOn()
+        Dim grid As frmGridRules = OpenGrid("Bills")
+        Using a = Answerer.Clicking("OK")
+            grid.RibbonButtonHelp.PerformClick()
+            Assert.Equal({"PowerRulesManager.frmGridEules.ShowHelpFile: OK", "Power Rules Manager: OK"}, a.Seen)
+        End Using
+        Assert.Matches("ShowHelpFile: Error loading .*Help.Power Rules Manager\.pdf", LogText())
+        Seed("Receipts")
+        grid.RibbonButtonRefresh.PerformClick()
+        Assert.Equal({"Bills", "Receipts"}, Column(grid, 3))
+        grid.Close()
+    End Sub
+
+End Class
