@@ -1,0 +1,218 @@
+Imports System.IO
+Imports System.Reflection
+Imports C1.Win.C1FlexGrid
+Imports PowerRulesManager
+Imports Xunit
+
+''' <summary>Jobs 8, 9, 11 and 17: delete, reorder, find/replace and run the rules of the grid.</summary>
+Public Class RuleListTests
+
+    Private Shared Function RuleNames() As String()
+        Dim rules = SavedRules()
+        Return Enumerable.Range(1, rules.Count).Select(Function(i) rules.Item(i).Name).ToArray()
+    End Function
+
+    Private Shared Function NameAt(grid As frmGridRules, row As Integer) As String
+        Return CStr(grid.grdRules(row, 3))
+    End Function
+
+    Private Shared Function RowOf(grid As frmGridRules, name As String) As Integer
+        For i As Integer = 1 To grid.grdRules.Rows.Count - 1
+            If NameAt(grid, i) = name Then Return i
+        Next
+        Return -1
+    End Function
+
+    Private Shared Sub SelectRows(grid As frmGridRules, ParamArray rows() As Integer)
+        grid.grdRules.Row = rows(0)
+        For Each r As Integer In rows
+            grid.grdRules.Rows(r).Selected = True
+        Next
+    End Sub
+
+    ''' <summary>The text of a message box (Mono's MessageBoxForm keeps it in msgbox_text), else its controls' texts.</summary>
+    Friend Shared Function Told(f As Form) As String
+        Dim fi As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Return f.Text & ": " & If(fi IsNot Nothing, CStr(fi.GetValue(f)), String.Join(" ", Answerer.AllControls(f).Select(Function(c) c.Text)))
+    End Function
+
+    ''' <summary>Answers every dialog by clicking caption and records what each said.</summary>
+    Friend Shared Function Answering(caption As String, said As List(Of String)) As Answerer
+        Return New Answerer(Sub(f)
+                                said.Add(Told(f))
+                                Answerer.Click(f, caption)
+                            End Sub)
+    End Function
+
+    Private Shared Function ExecuteLog() As String
+        Dim f As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "OutlookStandIn", "execute.log")
+        Return If(File.Exists(f), File.ReadAllText(f), "")
+    End Function
+
+    ' Job 8: the selected rules go after a Yes (button or Delete key), none after a No, and a grid
+    ' with unsaved changes refuses to delete.
+    <Fact> Public Sub DeletesSelectedRulesAfterConfirmation()
+        Dim grid As frmGridRules = OpenGrid("Alpha", "Beta", "Gamma", "Delta")
+        SelectRows(grid, RowOf(grid, "Alpha"), RowOf(grid, "Gamma"))
+        Dim said As New List(Of String)
+        Using Answering("No", said)
+            grid.RibbonButtonDelete.PerformClick()
+        End Using
+        Assert.Contains(said, Function(s) s.Contains("delete the 2 selected rules"))
+        Assert.Equal({"Alpha", "Beta", "Gamma", "Delta"}, RuleNames())
+
+        Using Answerer.Clicking("Yes")
+            grid.RibbonButtonDelete.PerformClick()
+        End Using
+        Assert.Equal({"Beta", "Delta"}, RuleNames())
+        Assert.Equal({"Beta", "Delta"}, {NameAt(grid, 1), NameAt(grid, 2)})
+
+        ' The Delete key on the grid does the same.
+        grid.grdRules.Row = RowOf(grid, "Delta")
+        Using Answerer.Clicking("Yes")
+            GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid.grdRules, {New KeyEventArgs(Keys.Delete)})
+        End Using
+        Assert.Equal({"Beta"}, RuleNames())
+
+        ' Unsaved changes first: nothing is deleted.
+        grid.RibbonButtonSaveAll.Enabled = True
+        grid.grdRules.Row = 1
+        said.Clear()
+        Using Answering("OK", said)
+            grid.RibbonButtonDelete.PerformClick()
+        End Using
+        Assert.Contains(said, Function(s) s.Contains("Save rules before deleting"))
+        Assert.Equal({"Beta"}, RuleNames())
+        grid.Dispose()
+    End Sub
+
+    ' Job 9: Move up/down change the grid; Set execution order and Save All store that order.
+    <Fact> Public Sub MovedRulesAreSavedInTheGridOrder()
+        Dim grid As frmGridRules = OpenGrid("Alpha", "Beta", "Gamma")
+        grid.grdRules.Row = 1
+        grid.RibbonButtonMoveDown.PerformClick()
+        Assert.Equal({"Beta", "Alpha", "Gamma"}, {NameAt(grid, 1), NameAt(grid, 2), NameAt(grid, 3)})
+        Assert.Equal(2, grid.grdRules.Row)
+        grid.grdRules.Row = 3
+        grid.RibbonButtonMoveUp.PerformClick()
+        Assert.Equal({"Beta", "Gamma", "Alpha"}, {NameAt(grid, 1), NameAt(grid, 2), NameAt(grid, 3)})
+        ' The first row cannot go up, the last cannot go down.
+        grid.grdRules.Row = 1
+        grid.RibbonButtonMoveUp.PerformClick()
+        grid.grdRules.Row = 3
+        grid.RibbonButtonMoveDown.PerformClick()
+        Assert.Equal({"Beta", "Gamma", "Alpha"}, {NameAt(grid, 1), NameAt(grid, 2), NameAt(grid, 3)})
+        Assert.True(grid.RibbonButtonSaveAll.Enabled)
+
+        grid.RibbonButtonSetExecutionOrder.PerformClick()
+        grid.RibbonButtonSaveAll.PerformClick()
+        Assert.Equal({"Beta", "Gamma", "Alpha"}, RuleNames())
+        Assert.Equal({"Beta", "Gamma", "Alpha"}, {NameAt(grid, 1), NameAt(grid, 2), NameAt(grid, 3)})
+        Assert.Equal(1, grid.grdRules(1, 1))
+        grid.Dispose()
+    End Sub
+
+    ' Job 11: Find next walks the matches down the grid, then says there are no more.
+    <Fact> Public Sub FindNextGoesFromMatchToMatch()
+        Dim grid As frmGridRules = OpenGrid("Invoices", "Travel", "Old invoices")
+        grid.RibbonTextBoxFind.Text = "invoice"
+        grid.grdRules.Row = 1
+        grid.grdRules.Col = 0
+        ' Each press goes to the next cell that matches: the name (column 3), then the
+        ' conditions (column 6) of the same row, then the next row that matches.
+        Dim found As New List(Of String)
+        For i As Integer = 1 To 4
+            grid.RibbonButtonFindNext.PerformClick()
+            found.Add(NameAt(grid, grid.grdRules.Row) & "/" & grid.grdRules.Col)
+        Next
+        Assert.Equal({"Invoices/3", "Invoices/6", "Old invoices/3", "Old invoices/6"}, found)
+        Dim said As New List(Of String)
+        Using Answering("OK", said)
+            grid.RibbonButtonFindNext.PerformClick()
+        End Using
+        Assert.Contains(said, Function(s) s.Contains("No more matches were found."))
+        grid.Dispose()
+    End Sub
+
+    ' Job 11: Replace a folder in the selected rules (read by their Order column on a sorted grid),
+    ' OK saves them; the others keep theirs.
+    <Fact> Public Sub ReplacesTheFolderOfTheSelectedRules()
+        Dim grid As frmGridRules = OpenGrid("Alpha", "Beta", "Gamma")
+        grid.grdRules.Sort(SortFlags.Descending, 3)
+        grid.grdRules.Row = RowOf(grid, "Beta")
+        Dim said As New List(Of String)
+        Dim answer As Action(Of Form) =
+            Sub(f)
+                If TypeOf f Is frmReplace Then
+                    Dim r As frmReplace = CType(f, frmReplace)
+                    r.txtSearchFor.Text = "Receipts"
+                    r.optLookInSelectedRules.Checked = True
+                    f.BeginInvoke(Sub()
+                                      ' The stand-in's folder picker returns its first node under Mono
+                                      ' whatever is chosen, so the folder is set as Choose Folder would.
+                                      Dim alpha As Object = r.olApp.GetNamespace("MAPI").Folders.Item(Mailbox).Folders.Item("Inbox").Folders.Item("Projects").Folders.Item("Alpha")
+                                      r.GetType().GetField("m_newFolder", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(r, alpha)
+                                      r.cmdReplace.PerformClick()
+                                      r.cmdOk.PerformClick()
+                                  End Sub)
+                Else
+                    said.Add(Told(f))
+                    Answerer.Click(f, "OK")
+                End If
+            End Sub
+        Using New Answerer(answer)
+            grid.RibbonButtonReplace.PerformClick()
+        End Using
+        Assert.Contains(said, Function(s) s.EndsWith(": Replaced 1 folder(s) in 1 selected rules"))
+        Dim saved = SavedRules()
+        Assert.Equal("Alpha", saved.Item("Beta").Actions.MoveToFolder.Folder.Name)
+        Assert.Equal("Receipts", saved.Item("Alpha").Actions.MoveToFolder.Folder.Name)
+        Assert.Equal("Receipts", saved.Item("Gamma").Actions.MoveToFolder.Folder.Name)
+        grid.Dispose()
+    End Sub
+
+    ' Job 17: Execute all runs every rule on the chosen folder; Execute selected on a sorted grid
+    ' runs the row's own rule; both with subfolders and the chosen option.
+    <Fact> Public Sub ExecutesAllOrTheSelectedRuleOnTheFolder()
+        Dim grid As frmGridRules = OpenGrid("Alpha", "Beta", "Gamma")
+        Dim said As New List(Of String)
+        Dim run As Action(Of Form) =
+            Sub(f)
+                Dim x As frmExecuteRules = TryCast(f, frmExecuteRules)
+                If x Is Nothing Then said.Add(Told(f)) : Answerer.Click(f, "OK") : Return
+                x.cboRunRulesOn.Text = "Unread Messages"
+                x.cmdRun.PerformClick()
+                x.cmdExit.PerformClick()
+            End Sub
+        Using New Answerer(run)
+            grid.RibbonButtonExecuteAllRules.PerformClick()
+        End Using
+        Assert.Empty(said)
+        Dim log As String = ExecuteLog()
+        For Each name As String In {"Alpha", "Beta", "Gamma"}
+            Assert.Contains("Execute rule '" & name & "' on folder '\\Mailbox - Pat Example\Inbox', include subfolders: True, option: olRuleExecuteUnreadMessages", log)
+        Next
+
+        File.Delete(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "OutlookStandIn", "execute.log"))
+        grid.grdRules.Sort(SortFlags.Descending, 3)
+        grid.grdRules.Row = 1
+        Assert.Equal("Gamma", NameAt(grid, 1))
+        Using New Answerer(run)
+            grid.RibbonButtonExecuteSelectedRules.PerformClick()
+        End Using
+        log = ExecuteLog()
+        Assert.Contains("Execute rule 'Gamma'", log)
+        Assert.DoesNotContain("Alpha", log)
+        Assert.DoesNotContain("Beta", log)
+
+        ' Unsaved changes first: nothing runs.
+        grid.RibbonButtonSaveAll.Enabled = True
+        said.Clear()
+        Using Answering("OK", said)
+            grid.RibbonButtonExecuteAllRules.PerformClick()
+        End Using
+        Assert.Contains(said, Function(s) s.Contains("You must Save All Rules"))
+        grid.Dispose()
+    End Sub
+
+End Class
