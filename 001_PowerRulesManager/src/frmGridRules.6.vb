@@ -63,7 +63,9 @@ Partial Public Class frmGridRules
                 End If
 
                 If rowFound > 0 Then
-                    If rowFound = rowStart And currentCol > colStart Then
+                    ' Only the first (leftmost) match right of the start cell in the start row is
+                    ' taken; a later column of that row does not replace it.
+                    If rowFound = rowStart And currentCol > colStart And currentBestMatch.Row <> rowStart Then
                         'Then we need to take the first match
                         errorLine = 6
                         currentBestMatch.Row = rowFound
