@@ -1,0 +1,141 @@
+Imports System.IO
+Imports PowerRulesManager
+Imports Xunit
+
+''' <summary>Jobs 14 and 15: backup to XML (+ RWZ), restore from XML or RWZ; FailedRules.xml.</summary>
+Public Class BackupRestoreTests
+
+    Private Shared Function RuleNames() As String()
+        Dim rules = SavedRules()
+        Return Enumerable.Range(1, rules.Count).Select(Function(i) rules.Item(i).Name).ToArray()
+    End Function
+
+    ''' <summary>
+    ''' Answers the file dialog with file (typed into its name box, then Save/Open), the restore
+    ''' choice with choice, and every message box with OK, recording what each said.
+    ''' </summary>
+    Private Shared Function Answering(file As String, choice As String, said As List(Of String)) As Answerer
+        Return New Answerer(
+            Sub(f)
+                said.Add(RuleListTests.Told(f))
+                If TypeOf f Is frmRestoreTypeWanted Then
+                    Answerer.Click(f, choice)
+                    Return
+                End If
+                Dim box As ComboBox = Answerer.AllControls(f).OfType(Of ComboBox).FirstOrDefault(Function(c) c.Name = "fileNameComboBox" OrElse c.DropDownStyle = ComboBoxStyle.DropDown)
+                Dim go As Button = Answerer.AllControls(f).OfType(Of Button).FirstOrDefault(Function(b) {"Save", "Open"}.Contains(b.Text.Replace("&", "")))
+                If box IsNot Nothing AndAlso go IsNot Nothing Then
+                    box.Text = file
+                    go.PerformClick()
+                Else
+                    Answerer.Click(f, "OK")
+                End If
+            End Sub)
+    End Function
+
+    Private Shared Function Folder() As String
+        Dim d As String = Path.Combine(Path.GetTempPath(), "t3-backup-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(d)
+        Return d
+    End Function
+
+    ' Job 14 + 15: a backup writes the XML and the RWZ where the user chose; restoring the XML
+    ' with Replace puts the rules back (once each), with Add adds them after the existing ones.
+    <Fact> Public Sub BackupThenRestoreReplacingOrAdding()
+        Dim grid As frmGridRules = OpenGrid("Alpha", "Beta")
+        Dim dir As String = Folder()
+        Dim xml As String = Path.Combine(dir, "MyRules.xml")
+        Dim said As New List(Of String)
+        Using Answering(xml, "", said)
+            grid.RibbonButtonBackup.PerformClick()
+        End Using
+        Assert.True(File.Exists(xml), String.Join(" | ", said))
+        Dim written As String = File.ReadAllText(xml)
+        Assert.Contains("<Name>Alpha</Name>", written)
+        Assert.Contains("<Name>Beta</Name>", written)
+        Assert.True(File.Exists(Path.Combine(dir, "MyRules-ClientRulesOnly.rwz")))
+        Assert.Equal(dir, GetSetting(ElnetoShared.CYSUtil.YSUtil_GetAppTitle(), Section, "SaveAsMRUPath", ""))
+
+        Seed("Gamma")
+        grid.RibbonButtonRefresh.PerformClick()
+        said.Clear()
+        Using Answering(xml, "Replace existing rules", said)
+            grid.RibbonButtonRestore.PerformClick()
+        End Using
+        Assert.Contains(said, Function(s) s.Contains("There were 2 rules successfully restored."))
+        Assert.Equal({"Alpha", "Beta"}, RuleNames())
+        Assert.Equal("Receipts", SavedRules().Item("Alpha").Actions.MoveToFolder.Folder.Name)
+
+        Using Answering(xml, "Add to existing rules", said)
+            grid.RibbonButtonRestore.PerformClick()
+        End Using
+        Assert.Equal({"Alpha", "Beta", "Alpha", "Beta"}, RuleNames())
+
+        ' Cancel changes nothing.
+        Using Answering(xml, "Cancel", said)
+            grid.RibbonButtonRestore.PerformClick()
+        End Using
+        Assert.Equal(4, SavedRules().Count)
+        grid.Dispose()
+    End Sub
+
+    Private Shared Function RuleXml(name As String, folderPath As String) As String
+        Return "<Rule><Enabled>True</Enabled><ExecutionOrder>1</ExecutionOrder><Name>" & name & "</Name><IsLocalRule>False</IsLocalRule>" &
+               "<RuleType>olRuleReceive</RuleType><Conditions><ConditionSubject Enabled=""True""><ConditionSubjectData0><![CDATA[" & name &
+               "]]></ConditionSubjectData0></ConditionSubject></Conditions><Actions><ActionMoveToFolder Enabled=""True""><ActionMoveToFolderData><![CDATA[" &
+               folderPath & "]]></ActionMoveToFolderData></ActionMoveToFolder></Actions><Exceptions></Exceptions></Rule>"
+    End Function
+
+    ' Job 15: a rule that cannot be restored goes to FailedRules.xml in the last used folder and
+    ' the others are restored; a file that is not a rules backup is refused and, even with
+    ' Replace chosen, the existing rules stay.
+    <Fact> Public Sub FailedRulesAreWrittenAndOtherFilesRefused()
+        Dim grid As frmGridRules = OpenGrid("Alpha", "Beta")
+        Dim dir As String = Folder()
+        Dim xml As String = Path.Combine(dir, "Mixed.xml")
+        File.WriteAllText(xml, "<?xml version=""1.0""?><Rules><FileVersion>4.0</FileVersion>" &
+                          RuleXml("Kept", "\\Mailbox - Pat Example\Inbox\Receipts") &
+                          RuleXml("Lost", "Unknown") & "</Rules>")
+        Dim said As New List(Of String)
+        Using Answering(xml, "Add to existing rules", said)
+            grid.RibbonButtonRestore.PerformClick()
+        End Using
+        Assert.Contains(said, Function(s) s.Contains("There were 1 rules successfully restored.") AndAlso s.Contains("and 1 rules that were skipped."))
+        Assert.Equal({"Alpha", "Beta", "Kept"}, RuleNames())
+        Dim failed As String = File.ReadAllText(Path.Combine(dir, "FailedRules.xml"))
+        Assert.Contains("<Name>Lost</Name>", failed)
+        Assert.DoesNotContain("<Name>Kept</Name>", failed)
+
+        Dim notRules As String = Path.Combine(dir, "Notes.xml")
+        File.WriteAllText(notRules, "just some notes, not rules")
+        said.Clear()
+        Using Answering(notRules, "Replace existing rules", said)
+            grid.RibbonButtonRestore.PerformClick()
+        End Using
+        Assert.Contains(said, Function(s) s.Contains("Could not read the rules from this file."))
+        ' A later change and Save All keeps every rule.
+        grid.grdRules.Row = 1
+        grid.RibbonButtonMoveDown.PerformClick()
+        grid.RibbonButtonSaveAll.PerformClick()
+        Assert.Equal({"Alpha", "Beta", "Kept"}, RuleNames().OrderBy(Function(n) n).ToArray())
+        grid.Dispose()
+    End Sub
+
+    ' Job 15: restoring the RWZ of a backup with Replace puts back the client rules.
+    <Fact> Public Sub RestoresFromRwz()
+        Dim grid As frmGridRules = OpenGrid("Alpha", "Beta")
+        Dim dir As String = Folder()
+        Dim said As New List(Of String)
+        Using Answering(Path.Combine(dir, "R.xml"), "", said)
+            grid.RibbonButtonBackup.PerformClick()
+        End Using
+        Seed("Gamma")
+        Using Answering(Path.Combine(dir, "R-ClientRulesOnly.rwz"), "Replace existing rules", said)
+            grid.RibbonButtonRestore.PerformClick()
+        End Using
+        Assert.Equal({"Alpha", "Beta"}, RuleNames())
+        Assert.Equal({"Alpha", "Beta"}, {CStr(grid.grdRules(1, 3)), CStr(grid.grdRules(2, 3))})
+        grid.Dispose()
+    End Sub
+
+End Class
