@@ -139,3 +139,93 @@ Public Class BackupRestoreTests
     End Sub
 
 End Class
+
+''' <summary>CPowerRule's XML backup and restore of each kind of condition, action and exception.</summary>
+Public Class RuleXmlRoundTripTests
+
+    ''' <summary>A rule of a fresh mailbox set up by fill, written as XML and restored into a new rule; both returned.</summary>
+    Private Shared Sub RoundTrip(fill As Action(Of Microsoft.Office.Interop.Outlook.Rule, Microsoft.Office.Interop.Outlook.NameSpace),
+                                 ByRef original As PowerRulesManagerShared.CPowerRule, ByRef restored As PowerRulesManagerShared.CPowerRule)
+        Fresh()
+        Dim ns As Microsoft.Office.Interop.Outlook.NameSpace = New OutlookStandIn.Application().GetNamespace("MAPI")
+        Dim rules As Microsoft.Office.Interop.Outlook.Rules = ns.Stores.Item(Mailbox).GetRules()
+        Dim r As Microsoft.Office.Interop.Outlook.Rule = rules.Create("Many", Microsoft.Office.Interop.Outlook.OlRuleType.olRuleReceive)
+        fill(r, ns)
+        original = New PowerRulesManagerShared.CPowerRule(r)
+        Dim copy As Microsoft.Office.Interop.Outlook.Rule = rules.Create("Copy", Microsoft.Office.Interop.Outlook.OlRuleType.olRuleReceive)
+        restored = New PowerRulesManagerShared.CPowerRule(copy)
+        Assert.True(restored.RestoreFromXML(original.XMLText), LogText())
+        rules.Save()
+    End Sub
+
+    <Fact> Public Sub ConditionsSurviveBackupAndRestore()
+        Dim original As PowerRulesManagerShared.CPowerRule = Nothing, restored As PowerRulesManagerShared.CPowerRule = Nothing
+        RoundTrip(Sub(r, ns)
+                      With r.Conditions
+                          .Subject.Text = {"invoice", "bill"} : .Subject.Enabled = True
+                          .Body.Text = {"urgent"} : .Body.Enabled = True
+                          .MessageHeader.Text = {"X-Tag"} : .MessageHeader.Enabled = True
+                          .CC.Enabled = True
+                          .HasAttachment.Enabled = True
+                          .FromRssFeed.FromRssFeed = {"Feed A", "Feed B"} : .FromRssFeed.Enabled = True
+                          .Category.Categories = {"Red Category"} : .Category.Enabled = True
+                          .Importance.Importance = Microsoft.Office.Interop.Outlook.OlImportance.olImportanceHigh : .Importance.Enabled = True
+                          .SenderAddress.Address = {"boss@example.com"} : .SenderAddress.Enabled = True
+                          .FormName.FormName = {"IPM.Note.Expense"} : .FormName.Enabled = True
+                      End With
+                  End Sub, original, restored)
+        Dim xml As String = original.ConditionsAsXML()
+        Assert.DoesNotContain("System.String[]", xml)
+        Assert.Contains("Feed A", xml)
+        Assert.Equal(xml, restored.ConditionsAsXML())
+        With restored.Conditions
+            Assert.True(.CC.Enabled)
+            Assert.False(.MeetingInviteOrUpdate.Enabled)
+            Assert.Equal({"Feed A", "Feed B"}, CType(.FromRssFeed.FromRssFeed, String()))
+            Assert.Equal(Microsoft.Office.Interop.Outlook.OlImportance.olImportanceHigh, .Importance.Importance)
+        End With
+    End Sub
+
+    <Fact> Public Sub ActionsSurviveBackupAndRestore()
+        Dim original As PowerRulesManagerShared.CPowerRule = Nothing, restored As PowerRulesManagerShared.CPowerRule = Nothing
+        RoundTrip(Sub(r, ns)
+                      r.Conditions.Subject.Text = {"x"} : r.Conditions.Subject.Enabled = True
+                      With r.Actions
+                          .CopyToFolder.Folder = ns.Folders.Item(Mailbox).Folders.Item("Inbox").Folders.Item("Newsletters") : .CopyToFolder.Enabled = True
+                          .AssignToCategory.Categories = {"Blue Category", "Green Category"} : .AssignToCategory.Enabled = True
+                          .MarkAsTask.FlagTo = "Follow up" : .MarkAsTask.MarkInterval = Microsoft.Office.Interop.Outlook.OlMarkInterval.olMarkTomorrow : .MarkAsTask.Enabled = True
+                          .PlaySound.FilePath = "C:\ding.wav" : .PlaySound.Enabled = True
+                          .DesktopAlert.Enabled = True
+                          .Stop.Enabled = True
+                      End With
+                  End Sub, original, restored)
+        Dim xml As String = original.ActionsAsXML()
+        Assert.Contains("Newsletters", xml)
+        Assert.Contains("Green Category", xml)
+        Assert.Contains("ding.wav", xml)
+        Assert.Equal(xml, restored.ActionsAsXML())
+    End Sub
+
+    <Fact> Public Sub ExceptionsSurviveBackupAndRestore()
+        Dim original As PowerRulesManagerShared.CPowerRule = Nothing, restored As PowerRulesManagerShared.CPowerRule = Nothing
+        RoundTrip(Sub(r, ns)
+                      r.Conditions.Subject.Text = {"x"} : r.Conditions.Subject.Enabled = True
+                      r.Actions.Stop.Enabled = True
+                      With r.Exceptions
+                          .Category.Categories = {"Yellow Category"} : .Category.Enabled = True
+                          .FormName.FormName = {"IPM.Note.Expense"} : .FormName.Enabled = True
+                          .CC.Enabled = True
+                          .FromRssFeed.FromRssFeed = {"Feed C"} : .FromRssFeed.Enabled = True
+                          .BodyOrSubject.Text = {"newsletter"} : .BodyOrSubject.Enabled = True
+                      End With
+                  End Sub, original, restored)
+        Dim xml As String = original.ExceptionsAsXML()
+        Assert.Contains("Yellow Category", xml)
+        Assert.Contains("IPM.Note.Expense", xml)
+        Assert.DoesNotContain("System.String[]", xml)
+        Assert.Equal(xml, restored.ExceptionsAsXML())
+        Assert.True(restored.Exceptions.CC.Enabled)
+        Assert.False(restored.Exceptions.MeetingInviteOrUpdate.Enabled)
+    End Sub
+
+End Class
