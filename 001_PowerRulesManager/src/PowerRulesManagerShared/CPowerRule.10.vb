@@ -452,6 +452,14 @@ Namespace PowerRulesManagerShared
                     ' being set.
                     markAlert = XMLDecode(alertNodeList.Item(0).InnerText)
                     olRule.Actions.NewItemAlert.Text = markAlert
+                ElseIf actionChildNode.Name = "ActionPlaySound" Then
+                    ' Written by ActionsAsXML with the sound file as its first child.
+                    actionData = actionChildNode.Attributes(0).InnerText
+
+                    If actionData = "True" Then
+                        olRule.Actions.PlaySound.Enabled = True
+                    End If
+                    olRule.Actions.PlaySound.FilePath = XMLDecode(actionChildNode.ChildNodes.Item(0).InnerText)
                 ElseIf actionChildNode.Name = "ActionNotifyDelivery" Then
                     actionData = actionChildNode.Attributes(0).InnerText
 
