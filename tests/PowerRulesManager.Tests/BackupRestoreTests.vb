@@ -129,6 +129,7 @@ Public Class BackupRestoreTests
         Using Answering(Path.Combine(dir, "R.xml"), "", said)
             grid.RibbonButtonBackup.PerformClick()
         End Using
+        Assert.True(File.Exists(Path.Combine(dir, "R-ClientRulesOnly.rwz")))
         Seed("Gamma")
         Using Answering(Path.Combine(dir, "R-ClientRulesOnly.rwz"), "Replace existing rules", said)
             grid.RibbonButtonRestore.PerformClick()

@@ -139,7 +139,7 @@ Public Class RuleListTests
     <Fact> Public Sub ReplacesTheFolderOfTheSelectedRules()
         Dim grid As frmGridRules = OpenGrid("Alpha", "Beta", "Gamma")
         grid.grdRules.Sort(SortFlags.Descending, 3)
-        grid.grdRules.Row = RowOf(grid, "Beta")
+        grid.grdRules.Row = RowOf(grid, "Alpha")
         Dim said As New List(Of String)
         Dim answer As Action(Of Form) =
             Sub(f)
@@ -150,8 +150,8 @@ Public Class RuleListTests
                     f.BeginInvoke(Sub()
                                       ' The stand-in's folder picker returns its first node under Mono
                                       ' whatever is chosen, so the folder is set as Choose Folder would.
-                                      Dim alpha As Object = r.olApp.GetNamespace("MAPI").Folders.Item(Mailbox).Folders.Item("Inbox").Folders.Item("Projects").Folders.Item("Alpha")
-                                      r.GetType().GetField("m_newFolder", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(r, alpha)
+                                      Dim target As Object = r.olApp.GetNamespace("MAPI").Folders.Item(Mailbox).Folders.Item("Inbox").Folders.Item("Projects").Folders.Item("Beta")
+                                      r.GetType().GetField("m_newFolder", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(r, target)
                                       r.cmdReplace.PerformClick()
                                       r.cmdOk.PerformClick()
                                   End Sub)
@@ -165,8 +165,8 @@ Public Class RuleListTests
         End Using
         Assert.Contains(said, Function(s) s.EndsWith(": Replaced 1 folder(s) in 1 selected rules"))
         Dim saved = SavedRules()
-        Assert.Equal("Alpha", saved.Item("Beta").Actions.MoveToFolder.Folder.Name)
-        Assert.Equal("Receipts", saved.Item("Alpha").Actions.MoveToFolder.Folder.Name)
+        Assert.Equal("Beta", saved.Item("Alpha").Actions.MoveToFolder.Folder.Name)
+        Assert.Equal("Receipts", saved.Item("Beta").Actions.MoveToFolder.Folder.Name)
         Assert.Equal("Receipts", saved.Item("Gamma").Actions.MoveToFolder.Folder.Name)
         grid.Dispose()
     End Sub
