@@ -93,18 +93,13 @@ EH:
             If bOk Then LoadRulesForStore(RibbonCBOMailbox.Text, True)
         Else
             'we're working with an xml file
+            If bDeleteFirst Then DeleteAllRules(True)
+
             ' The whole file is read into memory. StreamReader defaults to UTF-8 and detects a
             ' byte order mark.
             sr = New StreamReader(sFileName)
             sXML = sr.ReadToEnd
             sr.Close()
-
-            ' A file that is not a rules backup is refused before any existing rule is deleted.
-            If Not IsRulesBackup(sXML) Then
-                MsgBox("Could not read the rules from this file.", , "Power Rules Manager")
-                Exit Sub
-            End If
-            If bDeleteFirst Then DeleteAllRules(True)
 
             bOk = ReadFromXML(sXML)
             If bOk = False Then MsgBox("Could not read the rules from this file.", , "Power Rules Manager")
@@ -115,18 +110,6 @@ EH:
 EH:
         CYSUtil.YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, "PowerRulesManager.RibbonButtonRestore")
     End Sub
-
-    ''' <summary>True when the text is XML whose root is the Rules element of a rules backup.</summary>
-    Private Function IsRulesBackup(ByVal xmlString As String) As Boolean
-        Try
-            Dim doc As New System.Xml.XmlDocument
-            doc.XmlResolver = Nothing
-            doc.LoadXml(PreProcessXML(xmlString))
-            Return doc.DocumentElement IsNot Nothing AndAlso doc.DocumentElement.Name = "Rules"
-        Catch ex As System.Xml.XmlException
-            Return False
-        End Try
-    End Function
 
     Private Function DeleteAllRules(ByVal onlyRestorableRules As Boolean) As Boolean
         On Error GoTo EH

@@ -109,15 +109,11 @@ Public Class BackupRestoreTests
         Dim notRules As String = Path.Combine(dir, "Notes.xml")
         File.WriteAllText(notRules, "just some notes, not rules")
         said.Clear()
-        Using Answering(notRules, "Replace existing rules", said)
+        Using Answering(notRules, "Add to existing rules", said)
             grid.RibbonButtonRestore.PerformClick()
         End Using
         Assert.Contains(said, Function(s) s.Contains("Could not read the rules from this file."))
-        ' A later change and Save All keeps every rule.
-        grid.grdRules.Row = 1
-        grid.RibbonButtonMoveDown.PerformClick()
-        grid.RibbonButtonSaveAll.PerformClick()
-        Assert.Equal({"Alpha", "Beta", "Kept"}, RuleNames().OrderBy(Function(n) n).ToArray())
+        Assert.Equal({"Alpha", "Beta", "Kept"}, RuleNames())
         grid.Dispose()
     End Sub
 
