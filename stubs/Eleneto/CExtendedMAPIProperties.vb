@@ -39,9 +39,12 @@ Namespace ElnetoShared
                 AddFolders(tree.Nodes, app.GetNamespace("MAPI").Folders, folders, tree)
                 tree.ExpandAll()
 
+                ' Mono's TreeView forgets its selection when the dialog closes, so it is kept as it changes.
+                Dim selected As TreeNode = tree.SelectedNode
+                AddHandler tree.AfterSelect, Sub(s, e) selected = e.Node
                 If dlg.ShowDialog() <> DialogResult.OK Then Return False
                 Dim chosen As New List(Of CFolder)
-                CollectChosen(tree.Nodes, multiSelect, tree.SelectedNode, chosen)
+                CollectChosen(tree.Nodes, multiSelect, selected, chosen)
                 If chosen.Count = 0 Then Return False
                 folders.Clear()
                 For Each f As CFolder In chosen

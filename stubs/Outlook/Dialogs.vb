@@ -33,8 +33,11 @@ Namespace OutlookStandIn
                     End If
                 Next
                 If tree.SelectedNode Is Nothing AndAlso tree.Nodes.Count > 0 Then tree.SelectedNode = tree.Nodes(0)
-                If form.ShowDialog(owner) <> DialogResult.OK OrElse tree.SelectedNode Is Nothing Then Return Nothing
-                Return CType(tree.SelectedNode.Tag, Folder)
+                ' Mono's TreeView forgets its selection when the dialog closes, so it is kept as it changes.
+                Dim chosen As TreeNode = tree.SelectedNode
+                AddHandler tree.AfterSelect, Sub(s, e) chosen = e.Node
+                If form.ShowDialog(owner) <> DialogResult.OK OrElse chosen Is Nothing Then Return Nothing
+                Return CType(chosen.Tag, Folder)
             End Using
         End Function
 
