@@ -389,8 +389,9 @@ ErrHandler:
         grdRules.Sort(C1.Win.C1FlexGrid.SortFlags.Ascending, 3)
 
         ' Stops one short of the last row because each row is paired with the next. Three equal
-        ' names give two violators.
-        For rowIndex = 0 To grdRules.Rows.Count - 2
+        ' names give two violators. Starts below the fixed header row, whose caption "Name" is no
+        ' rule's name.
+        For rowIndex = grdRules.Rows.Fixed To grdRules.Rows.Count - 2
             currRow = grdRules.Rows(rowIndex)
             currName = currRow.Item(3)
             nextRow = grdRules.Rows(rowIndex + 1)
