@@ -26,7 +26,7 @@ Public Class ValidationTests
         ' Names are compared ignoring case; the mark sits on the name cell of one of the pair. A
         ' rule without a name is no one's twin.
         Assert.Equal({"4/3: This rule has the same name as the one in row 1"}, Marks(grid))
-        grid.Close()
+        Shut(grid)
     End Sub
 
     <Fact> Public Sub DuplicatesFixRemovesTheLaterCopy()
@@ -44,7 +44,7 @@ Public Class ValidationTests
         Assert.Empty(Marks(grid))
         Assert.Null(FixQuestion())
         Assert.Equal("Status: Ready", grid.lblStatus.Text)
-        grid.Close()
+        Shut(grid)
     End Sub
 
     <Fact> Public Sub StopProcessingFixAddsTheStepToMovingRules()
@@ -60,7 +60,7 @@ Public Class ValidationTests
         Assert.True(SavedRules().Item(1).Actions.Stop.Enabled)
         Assert.Equal("move the message to folder Receipts and stop processing more rules on this message", grid.grdRules(1, 7))
         Assert.Empty(Marks(grid))
-        grid.Close()
+        Shut(grid)
     End Sub
 
     ''' <summary>A sender that no longer resolves (saved) and a folder that went missing (after loading).</summary>
@@ -81,7 +81,7 @@ Public Class ValidationTests
 
         grid.RibbonButtonValidateClear.PerformClick()
         Assert.Empty(Marks(grid))
-        grid.Close()
+        Shut(grid)
     End Sub
 
     <Fact> Public Sub ConsolidationFixMergesConditionsOfRulesWithTheSameActions()
@@ -99,7 +99,7 @@ Public Class ValidationTests
         Assert.Equal({"Invoices", "News"}, SavedNames())
         Assert.Equal({"Invoice", "Order"}, CType(SavedRules().Item(1).Conditions.Subject.Text, String()))
         Assert.Empty(Marks(grid))
-        grid.Close()
+        Shut(grid)
     End Sub
 
     ''' <summary>No means no fix: the rules stay as saved and the marks stay on.</summary>
@@ -110,7 +110,7 @@ Public Class ValidationTests
         Assert.Null(FixQuestion())
         Assert.False(SavedRules().Item(1).Actions.Stop.Enabled)
         Assert.Equal({"1/7: " & NoStop, "2/7: " & NoStop}, Marks(grid))
-        grid.Close()
+        Shut(grid)
     End Sub
 
     ''' <summary>What each button says when it finds nothing, and that none runs over unsaved changes.</summary>
@@ -133,9 +133,7 @@ Public Class ValidationTests
             Assert.Equal("You must Save All Rules before performing this action.", shown.Last())
         End Using
         Assert.Empty(Marks(grid))
-        Using Answerer.Clicking("No")
-            grid.Close()
-        End Using
+        Shut(grid)
     End Sub
 
     ''' <summary>
@@ -157,7 +155,7 @@ Public Class ValidationTests
         Assert.Equal(5, shown.Count)
         Assert.DoesNotContain(shown, Function(s) s.StartsWith("Error occurred"))
         Assert.Empty(Marks(grid))
-        grid.Close()
+        Shut(grid)
     End Sub
 #End Region
 
@@ -176,13 +174,14 @@ Public Class ValidationTests
         Dim noActions As Outlook.Rule = AddRule(rules, "Watch", "Invoice", receipts)
         noActions.Actions.MoveToFolder.Enabled = False
 
-        Assert.Equal("True 2 Invalid folder", Check(noFolder))
-        Using a = Answerer.Clicking("OK")
+        ' The check of a rule that cannot be turned on reports it in a message box.
+        Using Answerer.Clicking("OK")
+            Assert.Equal("True 2 Invalid folder", Check(noFolder))
             Assert.Equal("True 3 Rule does not have all options set. Edit this rule to set the options.", Check(noText))
+            Assert.Equal("True 1 Warning: This rule has no conditions, so it will apply to ALL emails. Is this what you intended?", Check(noConditions))
+            Assert.Equal("False 0", Check(noActions).Substring(0, 7))
+            Assert.Equal("False 0", Check(AddRule(rules, "Bills", "Invoice", receipts)).Substring(0, 7))
         End Using
-        Assert.Equal("True 1 Warning: This rule has no conditions, so it will apply to ALL emails. Is this what you intended?", Check(noConditions))
-        Assert.Equal("False 0", Check(noActions).Substring(0, 7))
-        Assert.Equal("False 0", Check(AddRule(rules, "Bills", "Invoice", receipts)).Substring(0, 7))
     End Sub
 
     <Fact> Public Sub ConditionsAreIdenticalWhenTheirKindsMatch()
@@ -284,6 +283,13 @@ Public Class ValidationTests
         found.Sort()
         Return found.ToArray()
     End Function
+
+    ''' <summary>Closes the grid, answering No should it ask to save rules left unsaved.</summary>
+    Private Shared Sub Shut(grid As frmGridRules)
+        Using Answerer.Clicking("No")
+            grid.Close()
+        End Using
+    End Sub
 
     Private Shared Sub PressEveryCheck(grid As frmGridRules)
         For Each b As C1.Win.Ribbon.RibbonButton In {grid.RibbonButtonValidateRuleNames, grid.RibbonButtonValidateDuplicates, grid.RibbonButtonValidateStopActions,
