@@ -5,11 +5,6 @@ Imports Xunit
 ''' <summary>Jobs 14 and 15: backup to XML (+ RWZ), restore from XML or RWZ; FailedRules.xml.</summary>
 Public Class BackupRestoreTests
 
-    Private Shared Function RuleNames() As String()
-        Dim rules = SavedRules()
-        Return Enumerable.Range(1, rules.Count).Select(Function(i) rules.Item(i).Name).ToArray()
-    End Function
-
     ''' <summary>
     ''' Answers the file dialog with file (typed into its name box, then Save/Open), the restore
     ''' choice with choice, and every message box with OK, recording what each said.
@@ -17,7 +12,7 @@ Public Class BackupRestoreTests
     Private Shared Function Answering(file As String, choice As String, said As List(Of String)) As Answerer
         Return New Answerer(
             Sub(f)
-                said.Add(RuleListTests.Told(f))
+                said.Add(Answerer.Said(f))
                 If TypeOf f Is frmRestoreTypeWanted Then
                     Answerer.Click(f, choice)
                     Return
@@ -63,13 +58,13 @@ Public Class BackupRestoreTests
             grid.RibbonButtonRestore.PerformClick()
         End Using
         Assert.Contains(said, Function(s) s.Contains("There were 2 rules successfully restored."))
-        Assert.Equal({"Alpha", "Beta"}, RuleNames())
+        Assert.Equal({"Alpha", "Beta"}, SavedNames())
         Assert.Equal("Receipts", SavedRules().Item("Alpha").Actions.MoveToFolder.Folder.Name)
 
         Using Answering(xml, "Add to existing rules", said)
             grid.RibbonButtonRestore.PerformClick()
         End Using
-        Assert.Equal({"Alpha", "Beta", "Alpha", "Beta"}, RuleNames())
+        Assert.Equal({"Alpha", "Beta", "Alpha", "Beta"}, SavedNames())
 
         ' Cancel changes nothing.
         Using Answering(xml, "Cancel", said)
@@ -101,7 +96,7 @@ Public Class BackupRestoreTests
             grid.RibbonButtonRestore.PerformClick()
         End Using
         Assert.Contains(said, Function(s) s.Contains("There were 1 rules successfully restored.") AndAlso s.Contains("and 1 rules that were skipped."))
-        Assert.Equal({"Alpha", "Beta", "Kept"}, RuleNames())
+        Assert.Equal({"Alpha", "Beta", "Kept"}, SavedNames())
         Dim failed As String = File.ReadAllText(Path.Combine(dir, "FailedRules.xml"))
         Assert.Contains("<Name>Lost</Name>", failed)
         Assert.DoesNotContain("<Name>Kept</Name>", failed)
@@ -113,7 +108,7 @@ Public Class BackupRestoreTests
             grid.RibbonButtonRestore.PerformClick()
         End Using
         Assert.Contains(said, Function(s) s.Contains("Could not read the rules from this file."))
-        Assert.Equal({"Alpha", "Beta", "Kept"}, RuleNames())
+        Assert.Equal({"Alpha", "Beta", "Kept"}, SavedNames())
         grid.Dispose()
     End Sub
 
@@ -130,7 +125,7 @@ Public Class BackupRestoreTests
         Using Answering(Path.Combine(dir, "R-ClientRulesOnly.rwz"), "Replace existing rules", said)
             grid.RibbonButtonRestore.PerformClick()
         End Using
-        Assert.Equal({"Alpha", "Beta"}, RuleNames())
+        Assert.Equal({"Alpha", "Beta"}, SavedNames())
         Assert.Equal({"Alpha", "Beta"}, {CStr(grid.grdRules(1, 3)), CStr(grid.grdRules(2, 3))})
         grid.Dispose()
     End Sub

@@ -164,11 +164,6 @@ Public Class SaveAllTests
         Assert.True(grid.RibbonButtonSaveAll.Enabled)
     End Sub
 
-    Private Shared Function SavedNames() As String()
-        Dim rules As Outlook.Rules = SavedRules()
-        Return Enumerable.Range(1, rules.Count).Select(Function(i) rules.Item(i)).OrderBy(Function(r) r.ExecutionOrder).Select(Function(r) r.Name).ToArray()
-    End Function
-
     <Fact> Public Sub SaveAllSavesTheRulesAndRefreshReloadsThem()
         Dim grid As frmGridRules = OpenGrid("First", "Second")
         MoveFirstRuleDown(grid)
@@ -187,7 +182,7 @@ Public Class SaveAllTests
         MoveFirstRuleDown(grid)
         Using a = Answerer.Clicking("Cancel")
             grid.Close()
-            Assert.Equal("Power Rules Manager: Yes No Cancel", a.Seen.Single())
+            Assert.Equal("There are unsaved rules. Do you want to save them before exiting?", a.Seen.Single())
         End Using
         Assert.True(grid.Visible)
         ' Kept open, the rules can still be saved.
@@ -266,9 +261,9 @@ Public Class OutputTests
         Dim grid As frmGridRules = OpenGrid("Bills")
         Using a = Answerer.Clicking("OK")
             grid.RibbonButtonHelp.PerformClick()
-            Assert.Equal({"PowerRulesManager.frmGridEules.ShowHelpFile: OK", "Power Rules Manager: OK"}, a.Seen)
+            Assert.Matches("^Error loading .*Help.Power Rules Manager\.pdf", a.Seen(0))
+            Assert.StartsWith("An error occurred trying to display the help file.", a.Seen(1))
         End Using
-        Assert.Matches("ShowHelpFile: Error loading .*Help.Power Rules Manager\.pdf", LogText())
         Seed("Receipts")
         grid.RibbonButtonRefresh.PerformClick()
         Assert.Equal({"Bills", "Receipts"}, Column(grid, 3))

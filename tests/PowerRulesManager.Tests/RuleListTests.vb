@@ -7,11 +7,6 @@ Imports Xunit
 ''' <summary>Jobs 8, 9, 11 and 17: delete, reorder, find/replace and run the rules of the grid.</summary>
 Public Class RuleListTests
 
-    Private Shared Function RuleNames() As String()
-        Dim rules = SavedRules()
-        Return Enumerable.Range(1, rules.Count).Select(Function(i) rules.Item(i).Name).ToArray()
-    End Function
-
     Private Shared Function NameAt(grid As frmGridRules, row As Integer) As String
         Return CStr(grid.grdRules(row, 3))
     End Function
@@ -30,20 +25,6 @@ Public Class RuleListTests
         Next
     End Sub
 
-    ''' <summary>The text of a message box (Mono's MessageBoxForm keeps it in msgbox_text), else its controls' texts.</summary>
-    Friend Shared Function Told(f As Form) As String
-        Dim fi As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
-        Return f.Text & ": " & If(fi IsNot Nothing, CStr(fi.GetValue(f)), String.Join(" ", Answerer.AllControls(f).Select(Function(c) c.Text)))
-    End Function
-
-    ''' <summary>Answers every dialog by clicking caption and records what each said.</summary>
-    Friend Shared Function Answering(caption As String, said As List(Of String)) As Answerer
-        Return New Answerer(Sub(f)
-                                said.Add(Told(f))
-                                Answerer.Click(f, caption)
-                            End Sub)
-    End Function
-
     Private Shared Function ExecuteLog() As String
         Dim f As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "OutlookStandIn", "execute.log")
         Return If(File.Exists(f), File.ReadAllText(f), "")
@@ -59,12 +40,12 @@ Public Class RuleListTests
             grid.RibbonButtonDelete.PerformClick()
         End Using
         Assert.Contains(said, Function(s) s.Contains("delete the 2 selected rules"))
-        Assert.Equal({"Alpha", "Beta", "Gamma", "Delta"}, RuleNames())
+        Assert.Equal({"Alpha", "Beta", "Gamma", "Delta"}, SavedNames())
 
         Using Answerer.Clicking("Yes")
             grid.RibbonButtonDelete.PerformClick()
         End Using
-        Assert.Equal({"Beta", "Delta"}, RuleNames())
+        Assert.Equal({"Beta", "Delta"}, SavedNames())
         Assert.Equal({"Beta", "Delta"}, {NameAt(grid, 1), NameAt(grid, 2)})
 
         ' The Delete key on the grid does the same.
@@ -72,7 +53,7 @@ Public Class RuleListTests
         Using Answerer.Clicking("Yes")
             GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid.grdRules, {New KeyEventArgs(Keys.Delete)})
         End Using
-        Assert.Equal({"Beta"}, RuleNames())
+        Assert.Equal({"Beta"}, SavedNames())
 
         ' Unsaved changes first: nothing is deleted.
         grid.RibbonButtonSaveAll.Enabled = True
@@ -82,7 +63,7 @@ Public Class RuleListTests
             grid.RibbonButtonDelete.PerformClick()
         End Using
         Assert.Contains(said, Function(s) s.Contains("Save rules before deleting"))
-        Assert.Equal({"Beta"}, RuleNames())
+        Assert.Equal({"Beta"}, SavedNames())
         grid.Dispose()
     End Sub
 
@@ -106,7 +87,7 @@ Public Class RuleListTests
 
         grid.RibbonButtonSetExecutionOrder.PerformClick()
         grid.RibbonButtonSaveAll.PerformClick()
-        Assert.Equal({"Beta", "Gamma", "Alpha"}, RuleNames())
+        Assert.Equal({"Beta", "Gamma", "Alpha"}, SavedNames())
         Assert.Equal({"Beta", "Gamma", "Alpha"}, {NameAt(grid, 1), NameAt(grid, 2), NameAt(grid, 3)})
         Assert.Equal(1, grid.grdRules(1, 1))
         grid.Dispose()
@@ -156,14 +137,14 @@ Public Class RuleListTests
                                       r.cmdOk.PerformClick()
                                   End Sub)
                 Else
-                    said.Add(Told(f))
+                    said.Add(Answerer.Said(f))
                     Answerer.Click(f, "OK")
                 End If
             End Sub
         Using New Answerer(answer)
             grid.RibbonButtonReplace.PerformClick()
         End Using
-        Assert.Contains(said, Function(s) s.EndsWith(": Replaced 1 folder(s) in 1 selected rules"))
+        Assert.Contains(said, Function(s) s.EndsWith("Replaced 1 folder(s) in 1 selected rules"))
         Dim saved = SavedRules()
         Assert.Equal("Beta", saved.Item("Alpha").Actions.MoveToFolder.Folder.Name)
         Assert.Equal("Receipts", saved.Item("Beta").Actions.MoveToFolder.Folder.Name)
@@ -179,7 +160,7 @@ Public Class RuleListTests
         Dim run As Action(Of Form) =
             Sub(f)
                 Dim x As frmExecuteRules = TryCast(f, frmExecuteRules)
-                If x Is Nothing Then said.Add(Told(f)) : Answerer.Click(f, "OK") : Return
+                If x Is Nothing Then said.Add(Answerer.Said(f)) : Answerer.Click(f, "OK") : Return
                 x.cboRunRulesOn.Text = "Unread Messages"
                 x.cmdRun.PerformClick()
                 x.cmdExit.PerformClick()

@@ -84,6 +84,20 @@ Friend Module TestEnv
         rules.Save()
     End Sub
 
+    ''' <summary>The names of the mailbox's saved rules, in execution order.</summary>
+    Friend Function SavedNames() As String()
+        Dim rules As Outlook.Rules = SavedRules()
+        Return Enumerable.Range(1, rules.Count).Select(Function(i) rules.Item(i).Name).ToArray()
+    End Function
+
+    ''' <summary>Answers every dialog by clicking caption and records what each said (see Answerer.Said).</summary>
+    Friend Function Answering(caption As String, said As List(Of String)) As Answerer
+        Return New Answerer(Sub(f)
+                                said.Add(Answerer.Said(f))
+                                Answerer.Click(f, caption)
+                            End Sub)
+    End Function
+
     ''' <summary>A private field of a form (the values its handlers keep).</summary>
     Friend Function Field(Of T)(owner As Object, name As String) As T
         Return CType(owner.GetType().GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(owner), T)
@@ -125,6 +139,12 @@ Friend NotInheritable Class Answerer
         b.PerformClick()
     End Sub
 
+    ''' <summary>A message box's text (Mono's draws it and keeps it in msgbox_text); for other dialogs, the title and the controls' texts.</summary>
+    Public Shared Function Said(f As Form) As String
+        Dim text As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Return If(text IsNot Nothing, CStr(text.GetValue(f)), f.Text & ": " & String.Join(" ", AllControls(f).Select(Function(c) c.Text)))
+    End Function
+
     Public Shared Iterator Function AllControls(parent As Control) As IEnumerable(Of Control)
         For Each c As Control In parent.Controls
             Yield c
@@ -137,7 +157,7 @@ Friend NotInheritable Class Answerer
     Private Sub Tick(sender As Object, e As EventArgs) Handles m_timer.Tick
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
             If f.Modal AndAlso f.Visible AndAlso m_done.Add(f) Then
-                Seen.Add(f.Text & ": " & String.Join(" ", AllControls(f).Select(Function(c) c.Text)))
+                Seen.Add(Said(f))
                 m_answer(f)
             End If
         Next

@@ -73,7 +73,7 @@ Public Class ValidationTests
                                         End Sub)
         Field(Of Outlook.Rules)(grid, "m_olRules").Item(2).Actions.MoveToFolder.Folder = Nothing
         Dim shown As New List(Of String)
-        Using Reading(shown)
+        Using Answering("OK", shown)
             grid.RibbonButtonValidateFoldersAndContacts.PerformClick()
         End Using
         Assert.Equal({"There were 2 invalid rules found."}, shown)
@@ -120,7 +120,7 @@ Public Class ValidationTests
                                             AddRule(rules, "News", "News", f("Newsletters")).Actions.Stop.Enabled = True
                                         End Sub)
         Dim shown As New List(Of String)
-        Using Reading(shown)
+        Using Answering("OK", shown)
             PressEveryCheck(grid)
             Assert.Equal({"There were no rules with duplicate names found.", "There were no duplicate rules found.",
                           "There were no rules found with a Move action and without a Stop Processing More Rules action.",
@@ -149,7 +149,7 @@ Public Class ValidationTests
                                             r.Conditions.Subject.Enabled = True
                                         End Sub)
         Dim shown As New List(Of String)
-        Using Reading(shown)
+        Using Answering("OK", shown)
             PressEveryCheck(grid)
         End Using
         Assert.Equal(5, shown.Count)
@@ -264,11 +264,6 @@ Public Class ValidationTests
         Return (p.Invalid() & " " & p.InvalidACE() & " " & p.InvalidDescription()).Trim()
     End Function
 
-    Private Shared Function SavedNames() As String()
-        Dim rules As Outlook.Rules = SavedRules()
-        Return Enumerable.Range(1, rules.Count).Select(Function(i) rules.Item(i).Name).ToArray()
-    End Function
-
     ''' <summary>Every error mark the grid shows, as "order/column: text" (the stand-in's error tip text; column 0 is fixed).</summary>
     Private Shared Function Marks(grid As frmGridRules) As String()
         Dim g As C1.Win.C1FlexGrid.C1FlexGrid = grid.grdRules
@@ -297,15 +292,6 @@ Public Class ValidationTests
             b.PerformClick()
         Next
     End Sub
-
-    ''' <summary>Answers each message box with OK, keeping its text (Mono's message box draws it; it is in msgbox_text).</summary>
-    Private Shared Function Reading(shown As List(Of String)) As Answerer
-        Return New Answerer(Sub(f)
-                                Dim text As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
-                                shown.Add(If(text Is Nothing, f.Text, CStr(text.GetValue(f))))
-                                Answerer.Click(f, "OK")
-                            End Sub)
-    End Function
 
     ''' <summary>The open (modeless) question that offers the fix, or Nothing.</summary>
     Private Shared Function FixQuestion() As frmFixWanted
