@@ -3,99 +3,31 @@ Option Explicit On
 
 Imports System.Collections.ObjectModel
 Imports Microsoft.Office.Interop
-Imports Microsoft.Office.Interop.Outlook
-Imports PowerRulesManager.PowerRulesManagerShared
-Imports ElnetoShared.CYSUtil
 
-''' <summary>
-''' Lists the exceptions the rule may have and does not have yet, one line each in the words of the
-''' rule description, and turns the ticked ones on directly in ExistingRule. Returns OK when any
-''' was ticked, otherwise Cancel.
-''' </summary>
+''' <summary>Lists the exceptions the rule may have and does not have yet, and turns the ticked ones on.</summary>
 Public Class frmGetExceptions
+    Inherits frmGetACE
 
-    Private m_existingRule As Outlook.Rule
-    ''' <summary>
-    ''' A wrapper of its own over ExistingRule, so listing every allowable exception leaves the
-    ''' caller's CPowerRule and its description lists as they were.
-    ''' </summary>
-    Private m_powerRule As CPowerRule
-    ''' <summary>For each listed line, its index in the rule's allowable exceptions.</summary>
-    Private m_allowableIndex As New List(Of Integer)
-
-    Public WriteOnly Property ExistingRule() As Outlook.Rule
-        Set(ByVal value As Outlook.Rule)
-            m_existingRule = value
-        End Set
-    End Property
-
-    Private Sub frmGetExceptions_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        On Error GoTo ErrHandler
-
-        YSUtil_SetTheme(Me)
-
-        m_powerRule = New CPowerRule(m_existingRule)
-
-        ' Writing every exception into a box fills the rule's allowable list, one line per entry.
-        Dim box As New RichTextBoxEx.RichTextBoxEx
-        m_powerRule.ExceptionsAsRTF(box, True)
-        Dim lines() As String = box.Text.Replace(vbCr, "").Split(New String() {vbLf}, StringSplitOptions.RemoveEmptyEntries)
-        box.Dispose()
-
-        Dim enabledList As Collection(Of Object) = m_powerRule.EnabledConditionsList(m_existingRule.Exceptions)
-        Dim count As Integer = 0
-        ' 0 (olConditionUnknown) is never an allowable entry; it is what comes back when the list
-        ' was not built.
-        Do While AllowableException(count) <> 0
-            count = count + 1
-        Loop
-
-        Dim excType As OlRuleConditionType
-        For i As Integer = 0 To count - 1
-            excType = m_powerRule.GetAllowableExceptionByIndex(i)
-            If enabledList Is Nothing OrElse Not enabledList.Contains(excType) Then
-                m_allowableIndex.Add(i)
-                ' The description's own words when they line up with the list, else the type name.
-                If lines.Length = count Then
-                    clbItems.Items.Add(lines(i).Trim)
-                Else
-                    clbItems.Items.Add(excType.ToString)
-                End If
-            End If
-        Next i
-
-        Exit Sub
-
-ErrHandler:
-        YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, "PowerRulesManager.frmGetExceptions.Load")
+    Public Sub New()
+        Me.Name = "frmGetExceptions"
+        Me.Text = "Insert Exceptions"
+        lblPrompt.Text = "Which exception(s) do you want to check?"
     End Sub
 
-    ''' <summary>The allowable exception at index, or 0 past the end of the list.</summary>
-    Private Function AllowableException(ByVal index As Integer) As OlRuleConditionType
-        Try
-            Return m_powerRule.GetAllowableExceptionByIndex(index)
-        Catch ex As ArgumentOutOfRangeException
-            Return 0
-        End Try
+    Protected Overrides Sub WriteAll(ByVal box As RichTextBoxEx.RichTextBoxEx)
+        m_powerRule.ExceptionsAsRTF(box, True)
+    End Sub
+
+    Protected Overrides Function EnabledList(ByVal rule As Outlook.Rule) As Collection(Of Object)
+        Return m_powerRule.EnabledConditionsList(rule.Exceptions)
     End Function
 
-    Private Sub cmdOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdOK.Click
-        On Error GoTo ErrHandler
+    Protected Overrides Function AllowableByIndex(ByVal index As Integer) As Object
+        Return m_powerRule.GetAllowableExceptionByIndex(index)
+    End Function
 
-        If clbItems.CheckedIndices.Count = 0 Then
-            Me.DialogResult = System.Windows.Forms.DialogResult.Cancel
-        Else
-            For Each i As Integer In clbItems.CheckedIndices
-                m_powerRule.EnableException(m_powerRule.GetAllowableExceptionByIndex(m_allowableIndex(i)))
-            Next
-            Me.DialogResult = System.Windows.Forms.DialogResult.OK
-        End If
-        Me.Close()
-        Exit Sub
-
-ErrHandler:
-        YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, "PowerRulesManager.frmGetExceptions.cmdOK")
-        Me.DialogResult = System.Windows.Forms.DialogResult.OK
+    Protected Overrides Sub Enable(ByVal entryType As Object)
+        m_powerRule.EnableException(entryType)
     End Sub
 
 End Class

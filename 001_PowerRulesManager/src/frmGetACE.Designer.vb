@@ -1,5 +1,5 @@
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
-Partial Class frmGetExceptions
+Partial Class frmGetACE
     Inherits System.Windows.Forms.Form
 
     'Form overrides dispose to clean up the component list.
@@ -35,7 +35,6 @@ Partial Class frmGetExceptions
         Me.lblPrompt.Name = "lblPrompt"
         Me.lblPrompt.Size = New System.Drawing.Size(200, 13)
         Me.lblPrompt.TabIndex = 0
-        Me.lblPrompt.Text = "Which exception(s) do you want to check?"
         '
         'clbItems
         '
@@ -66,7 +65,7 @@ Partial Class frmGetExceptions
         Me.cmdCancel.Text = "&Cancel"
         Me.cmdCancel.UseVisualStyleBackColor = True
         '
-        'frmGetExceptions
+        'frmGetACE
         '
         Me.AcceptButton = Me.cmdOK
         Me.AutoScaleDimensions = New System.Drawing.SizeF(96.0!, 96.0!)
@@ -80,10 +79,9 @@ Partial Class frmGetExceptions
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
         Me.MaximizeBox = False
         Me.MinimizeBox = False
-        Me.Name = "frmGetExceptions"
+        Me.Name = "frmGetACE"
         Me.ShowInTaskbar = False
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
-        Me.Text = "Insert Exceptions"
         Me.ResumeLayout(False)
         Me.PerformLayout()
 
