@@ -33,8 +33,11 @@ Namespace OutlookStandIn
                     End If
                 Next
                 If tree.SelectedNode Is Nothing AndAlso tree.Nodes.Count > 0 Then tree.SelectedNode = tree.Nodes(0)
-                If form.ShowDialog(owner) <> DialogResult.OK OrElse tree.SelectedNode Is Nothing Then Return Nothing
-                Return CType(tree.SelectedNode.Tag, Folder)
+                ' Read when the dialog closes: Mono's TreeView loses its selection once the dialog is hidden.
+                Dim chosen As Folder = Nothing
+                AddHandler form.FormClosing, Sub() chosen = If(tree.SelectedNode Is Nothing, Nothing, CType(tree.SelectedNode.Tag, Folder))
+                If form.ShowDialog(owner) <> DialogResult.OK Then Return Nothing
+                Return chosen
             End Using
         End Function
 
