@@ -403,7 +403,8 @@ ErrHandler:
                 existingRule = m_olRules(indx)
 
                 iLoc = 8
-                If existingRule.Name = txtName.Text Then
+                ' Found by reference: a user's rule may have the same name as the new one.
+                If existingRule Is m_olRule Then
                     iLoc = 10
                     m_olRules.Remove(indx)
                     Exit For
@@ -421,6 +422,18 @@ ErrHandler:
                 iLoc = 16
                 If m_newRuleAsXML <> m_ruleAsXML Then
                     Dim result As Boolean
+                    iLoc = 17
+                    ' The snapshot lists only enabled parts, and RestoreFromXML only turns on what
+                    ' it lists, so parts inserted since load are turned off first.
+                    For Each c As Object In m_powerRule.EnabledConditionsList()
+                        m_powerRule.DisableCondition(CType(c, OlRuleConditionType))
+                    Next
+                    For Each a As Object In m_powerRule.EnabledActionsList()
+                        m_powerRule.DisableAction(CType(a, OlRuleActionType))
+                    Next
+                    For Each x As Object In m_powerRule.EnabledExceptionsList()
+                        m_powerRule.DisableException(CType(x, OlRuleConditionType))
+                    Next
                     iLoc = 18
                     result = m_powerRule.RestoreFromXML(m_ruleAsXML)
                 End If
@@ -479,7 +492,8 @@ ErrHandler:
         ' at load.
         m_olRule.ExecutionOrder = Convert.ToInt32(nudExecutionOrder.Value)
 
-        m_olRule.Name = txtName.Text
+        ' As in txtName_Validated, an empty box is not written: the rule keeps its name.
+        If txtName.Text <> "" Then m_olRule.Name = txtName.Text
         ' Hidden before RuleFinished(True) is raised, so the dialog is not on screen while the
         ' caller handles the save.
         Me.Hide()
