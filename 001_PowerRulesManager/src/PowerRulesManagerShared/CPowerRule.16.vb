@@ -687,7 +687,7 @@ Namespace PowerRulesManagerShared
                      Case OlRuleConditionType.olConditionSubject
                         olSubjectRuleCondition = m_ExceptionConditions.Subject
                         olConditionNameConditionType = olSubjectRuleCondition.ConditionType
-                        If olSubjectRuleCondition.Enabled Then
+                        If olSubjectRuleCondition.Enabled Or allExceptionsWanted Then
                            rtfExRuleAsText.SelectedText = "subject contains "
                            Me.m_allowableExceptions.Add(OlRuleConditionType.olConditionSubject)
                            asWords = olSubjectRuleCondition.Text
