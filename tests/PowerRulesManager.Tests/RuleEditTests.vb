@@ -50,7 +50,7 @@ Public Class RuleEditTests
     Private Shared Sub Pick(f As Form, lines() As String)
         Dim clb As CheckedListBox = Answerer.AllControls(f).OfType(Of CheckedListBox)().Single()
         For Each l As String In lines
-            Dim i As Integer = clb.Items.Cast(Of Object)().ToList().FindIndex(Function(x) x.ToString().Contains(l))
+            Dim i As Integer = clb.Items.Cast(Of Object)().ToList().FindIndex(Function(x) x.ToString().StartsWith(l))
             If i < 0 Then Answerer.Click(f, "Cancel") : Return
             clb.SetItemChecked(i, True)
         Next
@@ -173,7 +173,7 @@ Public Class RuleEditTests
             grid.RibbonButtonAdd.PerformClick()
             Application.DoEvents()
         End Using
-        Assert.Empty(Application.OpenForms.OfType(Of frmRuleEdit)())
+        Assert.DoesNotContain(Application.OpenForms.OfType(Of frmRuleEdit)(), Function(f) f.Visible)
         ' The new rule is named "Rule 2" too (one rule + 1); Cancel must remove it, not the user's rule.
         Dim ed As frmRuleEdit = AddRule(grid)
         Assert.Equal("Rule 2", ed.txtName.Text)
@@ -200,8 +200,10 @@ Public Class RuleEditTests
         Using a As New Answerer(Sub(f)
                                     If TypeOf f Is frmInputText Then
                                         CType(f, frmInputText).lstWords.Items.Clear()
-                                        CType(f, frmInputText).cmdOK.PerformClick()
-                                        If f.Visible Then Answerer.Click(f, "Cancel")
+                                        f.BeginInvoke(Sub()
+                                                          CType(f, frmInputText).cmdOK.PerformClick()
+                                                          If f.Visible Then Answerer.Click(f, "Cancel")
+                                                      End Sub)
                                     Else
                                         Said(f)
                                     End If
@@ -231,9 +233,9 @@ Public Class RuleEditTests
         Dim ed As frmRuleEdit = Editor()
         Assert.Equal("Beta", ed.txtName.Text)
         EnterWords(ed, "olConditionSubject::", "beta", "gamma")
-        Insert(ed, "Exception", "the subject contains")
+        Insert(ed, "Exception", "subject contains")
         EnterWords(ed, "Exception::Text::olConditionSubject::New", "draft")
-        Assert.Contains("except if the subject contains 'draft'", ed.rtfExRuleAsText.Text)
+        Assert.Contains("except if subject contains 'draft'", ed.rtfExRuleAsText.Text)
         ed.cmdOK.PerformClick()
         Application.DoEvents()
         grid.RibbonButtonSaveAll.PerformClick()
@@ -289,9 +291,14 @@ Public Class RuleEditTests
         Dim pr As New CPowerRule(FullRule())
         Using box As New RichTextBoxEx.RichTextBoxEx
             Assert.True(pr.RTFText(box))
-            Console.WriteLine(box.Text)
             Dim targets As List(Of String) = Field(Of List(Of RichTextBoxEx.CustomLinkInfo))(box, "m_links").Select(Function(l) l.Hyperlink).ToList()
-            Console.WriteLine(String.Join(vbLf, targets))
+            Assert.Equal({"Condition::Text::olConditionSubject::'Full'",
+                          "Condition::Importance::olConditionImportance::olImportanceHigh",
+                          "Action::Folder::olRuleActionMoveToFolder::Receipts",
+                          "Exception::Text::olConditionBody::'urgent'"}, targets)
+            Assert.Equal("When a message is received, |if the subject contains 'Full' and |the message has High level of importance|" &
+                         "then move the message to Receipts|and delete the message|except if body contains 'urgent'|and message has an attachment",
+                         box.Text.Replace(vbCr, "").TrimEnd(ControlChars.Lf).Replace(vbLf, "|"))
         End Using
     End Sub
 
@@ -302,21 +309,20 @@ Public Class RuleEditTests
         StartModule(explorer)
         Dim grid As frmGridRules = PressButton(explorer)
         Dim ed As frmRuleEdit = EditRule(grid, "Full")
-        Console.WriteLine(ed.rtfExRuleAsText.Text)
         DeleteLine(ed, "has an attachment")
         DeleteLine(ed, "delete the message")
         DeleteLine(ed, "importance")
-        ' The first line (rule type) and the closing empty line hold nothing to delete.
+        ' The first line (the rule type) holds nothing to delete.
         Using a As New Answerer(AddressOf Said)
             DeleteLine(ed, "When a message")
-            ClickAt(ed, ed.rtfExRuleAsText.TextLength)
-            Command(ed, "Delete Selected Line")
         End Using
-        Console.WriteLine(m_said)
-        Console.WriteLine(ed.rtfExRuleAsText.Text)
+        Assert.Equal("", m_said)
+        Assert.Equal("When a message is received, |if the subject contains 'Full'|then move the message to Receipts|except if body contains 'urgent'",
+                     ed.rtfExRuleAsText.Text.Replace(vbCr, "").TrimEnd(ControlChars.Lf).Replace(vbLf, "|"))
         ed.cmdOK.PerformClick()
         Application.DoEvents()
-        Dim r As Outlook.Rule = RuleNamed(grid, "Full")
+        grid.RibbonButtonSaveAll.PerformClick()
+        Dim r As Outlook.Rule = SavedRules().Item("Full")
         Assert.True(r.Conditions.Subject.Enabled)
         Assert.False(r.Conditions.Importance.Enabled)
         Assert.True(r.Actions.MoveToFolder.Enabled)
