@@ -422,18 +422,6 @@ ErrHandler:
                 iLoc = 16
                 If m_newRuleAsXML <> m_ruleAsXML Then
                     Dim result As Boolean
-                    iLoc = 17
-                    ' The snapshot lists only enabled parts, and RestoreFromXML only turns on what
-                    ' it lists, so parts inserted since load are turned off first.
-                    For Each c As Object In m_powerRule.EnabledConditionsList()
-                        m_powerRule.DisableCondition(CType(c, OlRuleConditionType))
-                    Next
-                    For Each a As Object In m_powerRule.EnabledActionsList()
-                        m_powerRule.DisableAction(CType(a, OlRuleActionType))
-                    Next
-                    For Each x As Object In m_powerRule.EnabledExceptionsList()
-                        m_powerRule.DisableException(CType(x, OlRuleConditionType))
-                    Next
                     iLoc = 18
                     result = m_powerRule.RestoreFromXML(m_ruleAsXML)
                 End If

@@ -14,8 +14,7 @@ Public Class RuleEditTests
 
     ''' <summary>Answers a message box with OK (or Yes), keeping its text in m_said.</summary>
     Private Sub Said(f As Form)
-        Dim t As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
-        m_said &= If(t Is Nothing, f.Text, CStr(t.GetValue(f))) & vbLf
+        m_said &= Answerer.Said(f) & vbLf
         Dim b As Button = Answerer.AllControls(f).OfType(Of Button)().FirstOrDefault(Function(x) {"OK", "Yes"}.Contains(x.Text.Replace("&", "")))
         If b IsNot Nothing Then b.PerformClick() Else f.Close()
     End Sub

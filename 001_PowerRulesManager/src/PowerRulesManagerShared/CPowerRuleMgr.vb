@@ -80,7 +80,8 @@ Partial Public Class CPowerRule
         firstChildNode = Nothing
 
         '-------------------
-        ' Restore the conditions
+        ' Restore the conditions. The XML lists only the enabled ones, so the others are turned off first.
+        DisableAllConditions()
         firstChildNode = ruleNode.ChildNodes(5)
         h_RestoreOK = RestoreConditionsFromNode(m_olRule, firstChildNode, h_NoError)
         ' Set the result
@@ -90,7 +91,8 @@ Partial Public Class CPowerRule
         firstChildNode = Nothing
 
         '-------------------
-        ' Restore the actions
+        ' Restore the actions. The XML lists only the enabled ones, so the others are turned off first.
+        DisableAllActions()
         firstChildNode = ruleNode.ChildNodes(6)
         a_RestoreOK = RestoreActionsFromNode(m_olRule, firstChildNode, a_NoError)
         ' Set the result
@@ -100,7 +102,8 @@ Partial Public Class CPowerRule
         firstChildNode = Nothing
 
         '-------------------
-        ' Restore the exceptions
+        ' Restore the exceptions. The XML lists only the enabled ones, so the others are turned off first.
+        DisableAllExceptions()
         firstChildNode = ruleNode.ChildNodes(7)
         e_RestoreOK = RestoreExceptionsFromNode(m_olRule, firstChildNode, e_NoError)
         ' Set the result
