@@ -82,6 +82,38 @@ Namespace OutlookStandIn
         End Function
     End Module
 
+    ''' <summary>A list whose items are found by 1-based number or by name: what the stand-in's lists share.</summary>
+    Public MustInherit Class NamedList(Of T As TI, TI)
+        Implements OL._List(Of TI), IEnumerable
+
+        Friend ReadOnly List As List(Of T)
+        Private ReadOnly m_name As Func(Of T, String)
+        Private ReadOnly m_what As String
+
+        Friend Sub New(list As List(Of T), name As Func(Of T, String), what As String)
+            Me.List = list
+            m_name = name
+            m_what = what
+        End Sub
+
+        Public ReadOnly Property Count As Integer Implements OL._List(Of TI).Count
+            Get
+                Return List.Count
+            End Get
+        End Property
+
+        ''' <summary>A missing name or number raises MAPI_E_NOT_FOUND.</summary>
+        Default Public ReadOnly Property Item(Index As Object) As TI Implements OL._List(Of TI).Item
+            Get
+                Return ItemOf(List, Index, m_name, m_what)
+            End Get
+        End Property
+
+        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return List.GetEnumerator()
+        End Function
+    End Class
+
     Public Class Application
         Implements OL.Application
 
@@ -139,7 +171,7 @@ Namespace OutlookStandIn
             Dim user As XElement = root.<currentUser>.First()
             m_currentUser = New Recipient(Me, user.@name)
             m_currentUser.AddressEntry = AddressEntry.OneOff(user.@name, "SMTP", user.@address)
-            m_topFolders = New Folders(Me, Nothing)
+            m_topFolders = New Folders(Nothing)
             For Each e As XElement In root.<stores>.<store>
                 Dim st As New Store(Me, e)
                 StoreList.Add(st)
@@ -267,29 +299,12 @@ Namespace OutlookStandIn
     End Class
 
     Public Class Stores
+        Inherits NamedList(Of Store, OL.Store)
         Implements OL.Stores
 
-        Private ReadOnly m_list As List(Of Store)
-
         Friend Sub New(list As List(Of Store))
-            m_list = list
+            MyBase.New(list, Function(x) x.DisplayName, "store")
         End Sub
-
-        Public ReadOnly Property Count As Integer Implements OL.Stores.Count
-            Get
-                Return m_list.Count
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(Index As Object) As OL.Store Implements OL.Stores.Item
-            Get
-                Return ItemOf(m_list, Index, Function(s) s.DisplayName, "store")
-            End Get
-        End Property
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return m_list.GetEnumerator()
-        End Function
     End Class
 
     ''' <summary>A store; the committed rules of a store with rules live in a file under the application data folder.</summary>
@@ -376,29 +391,16 @@ Namespace OutlookStandIn
     End Class
 
     Public Class Folders
+        Inherits NamedList(Of Folder, OL.MAPIFolder)
         Implements OL.Folders
 
-        Friend ReadOnly List As New List(Of Folder)
-        Private ReadOnly m_session As [NameSpace]
         Private ReadOnly m_owner As Folder
 
-        Friend Sub New(session As [NameSpace], owner As Folder)
-            m_session = session
+        ''' <summary>The folders below owner; below Nothing, the stores' roots.</summary>
+        Friend Sub New(owner As Folder)
+            MyBase.New(New List(Of Folder), Function(f) f.Name, "folder")
             m_owner = owner
         End Sub
-
-        Public ReadOnly Property Count As Integer Implements OL.Folders.Count
-            Get
-                Return List.Count
-            End Get
-        End Property
-
-        ''' <summary>By 1-based number or by name; a missing name raises.</summary>
-        Default Public ReadOnly Property Item(Index As Object) As OL.MAPIFolder Implements OL.Folders.Item
-            Get
-                Return ItemOf(List, Index, Function(f) f.Name, "folder")
-            End Get
-        End Property
 
         Public Function Add(Name As String, Optional Type As Object = Nothing) As OL.MAPIFolder Implements OL.Folders.Add
             If m_owner Is Nothing Then Throw Fail("A store cannot be added here.")
@@ -406,10 +408,6 @@ Namespace OutlookStandIn
             Dim folder As New Folder(m_owner.Store, m_owner, Name)
             List.Add(folder)
             Return folder
-        End Function
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return List.GetEnumerator()
         End Function
     End Class
 
@@ -427,7 +425,7 @@ Namespace OutlookStandIn
             Me.Store = store
             Me.Parent = parent
             m_name = name
-            m_children = New Folders(store.Session, Me)
+            m_children = New Folders(Me)
             m_id = MakeID("folder|" & store.StoreID & "|" & String.Join("\", PathNames()))
         End Sub
 
@@ -493,25 +491,12 @@ Namespace OutlookStandIn
     End Class
 
     Public Class Accounts
+        Inherits NamedList(Of Account, OL.Account)
         Implements OL.Accounts
 
-        Private ReadOnly m_list As List(Of Account)
-
         Friend Sub New(list As List(Of Account))
-            m_list = list
+            MyBase.New(list, Function(x) x.DisplayName, "account")
         End Sub
-
-        Public ReadOnly Property Count As Integer Implements OL.Accounts.Count
-            Get
-                Return m_list.Count
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(Index As Object) As OL.Account Implements OL.Accounts.Item
-            Get
-                Return ItemOf(m_list, Index, Function(a) a.DisplayName, "account")
-            End Get
-        End Property
     End Class
 
     Public Class Account
@@ -531,25 +516,12 @@ Namespace OutlookStandIn
     End Class
 
     Public Class AddressLists
+        Inherits NamedList(Of AddressList, OL.AddressList)
         Implements OL.AddressLists
 
-        Private ReadOnly m_list As List(Of AddressList)
-
         Friend Sub New(list As List(Of AddressList))
-            m_list = list
+            MyBase.New(list, Function(x) x.Name, "address list")
         End Sub
-
-        Public ReadOnly Property Count As Integer Implements OL.AddressLists.Count
-            Get
-                Return m_list.Count
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(Index As Object) As OL.AddressList Implements OL.AddressLists.Item
-            Get
-                Return ItemOf(m_list, Index, Function(a) a.Name, "address list")
-            End Get
-        End Property
     End Class
 
     Public Class AddressList
@@ -647,25 +619,12 @@ Namespace OutlookStandIn
     End Class
 
     Public Class Categories
+        Inherits NamedList(Of Category, OL.Category)
         Implements OL.Categories
 
-        Private ReadOnly m_list As List(Of Category)
-
         Friend Sub New(list As List(Of Category))
-            m_list = list
+            MyBase.New(list, Function(x) x.Name, "category")
         End Sub
-
-        Public ReadOnly Property Count As Integer Implements OL.Categories.Count
-            Get
-                Return m_list.Count
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(Index As Object) As OL.Category Implements OL.Categories.Item
-            Get
-                Return ItemOf(m_list, Index, Function(c) c.Name, "category")
-            End Get
-        End Property
     End Class
 
     Public Class Category
@@ -679,26 +638,15 @@ Namespace OutlookStandIn
     End Class
 
     Public Class Recipients
-        Implements OL.Recipients, IEnumerable
+        Inherits NamedList(Of Recipient, OL.Recipient)
+        Implements OL.Recipients
 
-        Friend ReadOnly List As New List(Of Recipient)
         Private ReadOnly m_session As [NameSpace]
 
         Friend Sub New(session As [NameSpace])
+            MyBase.New(New List(Of Recipient), Function(r) r.Name, "recipient")
             m_session = session
         End Sub
-
-        Public ReadOnly Property Count As Integer Implements OL.Recipients.Count
-            Get
-                Return List.Count
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(Index As Object) As OL.Recipient Implements OL.Recipients.Item
-            Get
-                Return ItemOf(List, Index, Function(r) r.Name, "recipient")
-            End Get
-        End Property
 
         Public Function Add(Name As String) As OL.Recipient Implements OL.Recipients.Add
             Dim r As New Recipient(m_session, Name)
@@ -716,10 +664,6 @@ Namespace OutlookStandIn
                 If Not r.Resolve() Then all = False
             Next
             Return all
-        End Function
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return List.GetEnumerator()
         End Function
     End Class
 

@@ -38,10 +38,14 @@ Namespace Microsoft.Office.Interop.Outlook
         Function PickFolder() As MAPIFolder
     End Interface
 
-    Public Interface Stores
-        Inherits IEnumerable
+    ''' <summary>Not an Outlook interface: what its lists share (Count, Item by 1-based number or by name), so that one stand-in class serves them.</summary>
+    Public Interface _List(Of T)
         ReadOnly Property Count As Integer
-        Default ReadOnly Property Item(Index As Object) As Store
+        Default ReadOnly Property Item(Index As Object) As T
+    End Interface
+
+    Public Interface Stores
+        Inherits _List(Of Store), IEnumerable
     End Interface
 
     Public Interface Store
@@ -67,15 +71,12 @@ Namespace Microsoft.Office.Interop.Outlook
     End Interface
 
     Public Interface Folders
-        Inherits IEnumerable
-        ReadOnly Property Count As Integer
-        Default ReadOnly Property Item(Index As Object) As MAPIFolder
+        Inherits _List(Of MAPIFolder), IEnumerable
         Function Add(Name As String, Optional Type As Object = Nothing) As MAPIFolder
     End Interface
 
     Public Interface Accounts
-        ReadOnly Property Count As Integer
-        Default ReadOnly Property Item(Index As Object) As Account
+        Inherits _List(Of Account)
     End Interface
 
     Public Interface Account
@@ -83,8 +84,7 @@ Namespace Microsoft.Office.Interop.Outlook
     End Interface
 
     Public Interface AddressLists
-        ReadOnly Property Count As Integer
-        Default ReadOnly Property Item(Index As Object) As AddressList
+        Inherits _List(Of AddressList)
     End Interface
 
     Public Interface AddressList
@@ -104,8 +104,7 @@ Namespace Microsoft.Office.Interop.Outlook
     End Interface
 
     Public Interface Categories
-        ReadOnly Property Count As Integer
-        Default ReadOnly Property Item(Index As Object) As Category
+        Inherits _List(Of Category)
     End Interface
 
     Public Interface Category
@@ -113,8 +112,7 @@ Namespace Microsoft.Office.Interop.Outlook
     End Interface
 
     Public Interface Recipients
-        ReadOnly Property Count As Integer
-        Default ReadOnly Property Item(Index As Object) As Recipient
+        Inherits _List(Of Recipient)
         Function Add(Name As String) As Recipient
         Sub Remove(Index As Integer)
         Function ResolveAll() As Boolean
@@ -146,8 +144,7 @@ Namespace Microsoft.Office.Interop.Outlook
     End Interface
 
     Public Interface Rules
-        ReadOnly Property Count As Integer
-        Default ReadOnly Property Item(Index As Object) As Rule
+        Inherits _List(Of Rule)
         Function Create(Name As String, RuleType As OlRuleType) As Rule
         Sub Remove(Index As Object)
         Sub Save(Optional ShowProgress As Object = Nothing)
@@ -204,62 +201,54 @@ Namespace Microsoft.Office.Interop.Outlook
         ReadOnly Property ToOrCc As RuleCondition
     End Interface
 
+    ''' <summary>What every condition has; the per-kind interfaces below add their value.</summary>
     Public Interface RuleCondition
         ReadOnly Property ConditionType As OlRuleConditionType
         Property Enabled As Boolean
     End Interface
 
     Public Interface TextRuleCondition
-        ReadOnly Property ConditionType As OlRuleConditionType
-        Property Enabled As Boolean
+        Inherits RuleCondition
         Property Text As Object
     End Interface
 
     Public Interface AddressRuleCondition
-        ReadOnly Property ConditionType As OlRuleConditionType
-        Property Enabled As Boolean
+        Inherits RuleCondition
         Property Address As Object
     End Interface
 
     Public Interface CategoryRuleCondition
-        ReadOnly Property ConditionType As OlRuleConditionType
-        Property Enabled As Boolean
+        Inherits RuleCondition
         Property Categories As Object
     End Interface
 
     Public Interface FormNameRuleCondition
-        ReadOnly Property ConditionType As OlRuleConditionType
-        Property Enabled As Boolean
+        Inherits RuleCondition
         Property FormName As Object
     End Interface
 
     Public Interface FromRssFeedRuleCondition
-        ReadOnly Property ConditionType As OlRuleConditionType
-        Property Enabled As Boolean
+        Inherits RuleCondition
         Property FromRssFeed As Object
     End Interface
 
     Public Interface ImportanceRuleCondition
-        ReadOnly Property ConditionType As OlRuleConditionType
-        Property Enabled As Boolean
+        Inherits RuleCondition
         Property Importance As OlImportance
     End Interface
 
     Public Interface AccountRuleCondition
-        ReadOnly Property ConditionType As OlRuleConditionType
-        Property Enabled As Boolean
+        Inherits RuleCondition
         Property Account As Account
     End Interface
 
     Public Interface SenderInAddressListRuleCondition
-        ReadOnly Property ConditionType As OlRuleConditionType
-        Property Enabled As Boolean
+        Inherits RuleCondition
         Property AddressList As AddressList
     End Interface
 
     Public Interface ToOrFromRuleCondition
-        ReadOnly Property ConditionType As OlRuleConditionType
-        Property Enabled As Boolean
+        Inherits RuleCondition
         ReadOnly Property Recipients As Recipients
     End Interface
 
@@ -285,45 +274,40 @@ Namespace Microsoft.Office.Interop.Outlook
         ReadOnly Property [Stop] As RuleAction
     End Interface
 
+    ''' <summary>What every action has; the per-kind interfaces below add their value.</summary>
     Public Interface RuleAction
         ReadOnly Property ActionType As OlRuleActionType
         Property Enabled As Boolean
     End Interface
 
     Public Interface SendRuleAction
-        ReadOnly Property ActionType As OlRuleActionType
-        Property Enabled As Boolean
+        Inherits RuleAction
         ReadOnly Property Recipients As Recipients
     End Interface
 
     Public Interface MoveOrCopyRuleAction
-        ReadOnly Property ActionType As OlRuleActionType
-        Property Enabled As Boolean
+        Inherits RuleAction
         Property Folder As Folder
     End Interface
 
     Public Interface AssignToCategoryRuleAction
-        ReadOnly Property ActionType As OlRuleActionType
-        Property Enabled As Boolean
+        Inherits RuleAction
         Property Categories As Object
     End Interface
 
     Public Interface MarkAsTaskRuleAction
-        ReadOnly Property ActionType As OlRuleActionType
-        Property Enabled As Boolean
+        Inherits RuleAction
         Property FlagTo As String
         Property MarkInterval As OlMarkInterval
     End Interface
 
     Public Interface NewItemAlertRuleAction
-        ReadOnly Property ActionType As OlRuleActionType
-        Property Enabled As Boolean
+        Inherits RuleAction
         Property Text As String
     End Interface
 
     Public Interface PlaySoundRuleAction
-        ReadOnly Property ActionType As OlRuleActionType
-        Property Enabled As Boolean
+        Inherits RuleAction
         Property FilePath As String
     End Interface
 

@@ -7,29 +7,18 @@ Namespace OutlookStandIn
 
     ''' <summary>A store's rules, in execution order (ExecutionOrder = 1-based index). Save validates and commits them.</summary>
     Public Class Rules
-        Implements OL.Rules, IEnumerable
+        Inherits NamedList(Of Rule, OL.Rule)
+        Implements OL.Rules
 
         Friend ReadOnly Store As Store
-        Friend ReadOnly List As New List(Of Rule)
 
         Friend Sub New(store As Store, data As IEnumerable(Of XElement))
+            MyBase.New(New List(Of Rule), Function(r) r.Name, "rule")
             Me.Store = store
             For Each e As XElement In data
                 List.Add(Rule.FromXml(Me, e))
             Next
         End Sub
-
-        Public ReadOnly Property Count As Integer Implements OL.Rules.Count
-            Get
-                Return List.Count
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(Index As Object) As OL.Rule Implements OL.Rules.Item
-            Get
-                Return ItemOf(List, Index, Function(r) r.Name, "rule")
-            End Get
-        End Property
 
         ''' <summary>Appends a new, enabled rule with nothing set.</summary>
         Public Function Create(Name As String, RuleType As OL.OlRuleType) As OL.Rule Implements OL.Rules.Create
@@ -57,10 +46,6 @@ Namespace OutlookStandIn
             List.Remove(r)
             List.Insert(Math.Max(0, Math.Min(List.Count, order - 1)), r)
         End Sub
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return List.GetEnumerator()
-        End Function
     End Class
 
     Public Class Rule
@@ -222,13 +207,21 @@ Namespace OutlookStandIn
         End Function
     End Class
 
-    ''' <summary>What conditions and actions share: an on/off flag, the values they hold, and how they are saved.</summary>
+    ''' <summary>What conditions and actions share: an on/off flag, the values they hold, and how they are saved.
+    ''' Many hold a list of words (saved under the element name given) or people; the others override Missing/WriteValues/ReadValues.</summary>
     Public MustInherit Class RulePart
         Friend ReadOnly Session As [NameSpace]
+        ''' <summary>The people of a part that holds people (set by its constructor), else Nothing.</summary>
+        Protected People As Recipients
+        Private ReadOnly m_wordsName As String
+        Private ReadOnly m_wordsMissing As String
+        Private m_words As String()
         Private m_enabled As Boolean
 
-        Friend Sub New(session As [NameSpace])
+        Friend Sub New(session As [NameSpace], wordsName As String, wordsMissing As String)
             Me.Session = session
+            m_wordsName = wordsName
+            m_wordsMissing = wordsMissing
         End Sub
 
         Friend MustOverride ReadOnly Property TypeName As String
@@ -243,15 +236,31 @@ Namespace OutlookStandIn
             End Set
         End Property
 
+        ''' <summary>The list of words, set as String(), String or any list and read back as a String() copy.</summary>
+        Protected Property Words As Object
+            Get
+                Return If(m_words Is Nothing, Nothing, m_words.Clone())
+            End Get
+            Set(value As Object)
+                m_words = ToStrings(value)
+            End Set
+        End Property
+
         ''' <summary>What this part lacks when enabled, or "".</summary>
         Friend Overridable Function Missing() As String
-            Return ""
+            If m_wordsName IsNot Nothing AndAlso Not HasText(m_words) Then Return m_wordsMissing
+            Return If(People IsNot Nothing AndAlso People.Count = 0, "no people for " & TypeName, "")
         End Function
 
         Friend Overridable Sub WriteValues(e As XElement)
+            If m_words IsNot Nothing Then e.Add(New XElement(m_wordsName, m_words.Select(Function(s) New XElement("v", s))))
+            If People IsNot Nothing Then e.Add(People.List.Select(Function(r) r.ToXml()))
         End Sub
 
         Friend Overridable Sub ReadValues(e As XElement)
+            Dim list As XElement = If(m_wordsName Is Nothing, Nothing, e.Element(m_wordsName))
+            If list IsNot Nothing Then m_words = list.<v>.Select(Function(v) v.Value).ToArray()
+            If People IsNot Nothing Then People.List.AddRange(e.<recipient>.Select(Function(r) Recipient.FromXml(Session, r)))
         End Sub
 
         ''' <summary>Nothing for a part that is off and holds nothing.</summary>
@@ -265,23 +274,6 @@ Namespace OutlookStandIn
             m_enabled = CBool(e.@enabled)
             ReadValues(e)
         End Sub
-
-        Protected Shared Sub WriteStrings(e As XElement, name As String, values As String())
-            If values IsNot Nothing Then e.Add(New XElement(name, values.Select(Function(s) New XElement("v", s))))
-        End Sub
-
-        Protected Shared Function ReadStrings(e As XElement, name As String) As String()
-            Dim list As XElement = e.Element(name)
-            Return If(list Is Nothing, Nothing, list.<v>.Select(Function(v) v.Value).ToArray())
-        End Function
-
-        Protected Shared Function ReadRecipients(session As [NameSpace], e As XElement) As Recipients
-            Dim recips As New Recipients(session)
-            For Each r As XElement In e.<recipient>
-                recips.List.Add(Recipient.FromXml(session, r))
-            Next
-            Return recips
-        End Function
     End Class
 
     Public Class RuleConditions
@@ -295,6 +287,31 @@ Namespace OutlookStandIn
                 Items.Add(RuleCondition.Make(session, t))
             Next
             Items.RemoveAt(0)
+            Account = Find(OL.OlRuleConditionType.olConditionAccount)
+            AnyCategory = Find(OL.OlRuleConditionType.olConditionAnyCategory)
+            Body = Find(OL.OlRuleConditionType.olConditionBody)
+            BodyOrSubject = Find(OL.OlRuleConditionType.olConditionBodyOrSubject)
+            Category = Find(OL.OlRuleConditionType.olConditionCategory)
+            CC = Find(OL.OlRuleConditionType.olConditionCc)
+            FormName = Find(OL.OlRuleConditionType.olConditionFormName)
+            From = Find(OL.OlRuleConditionType.olConditionFrom)
+            FromAnyRSSFeed = Find(OL.OlRuleConditionType.olConditionFromAnyRssFeed)
+            FromRssFeed = Find(OL.OlRuleConditionType.olConditionFromRssFeed)
+            HasAttachment = Find(OL.OlRuleConditionType.olConditionHasAttachment)
+            Importance = Find(OL.OlRuleConditionType.olConditionImportance)
+            MeetingInviteOrUpdate = Find(OL.OlRuleConditionType.olConditionMeetingInviteOrUpdate)
+            MessageHeader = Find(OL.OlRuleConditionType.olConditionMessageHeader)
+            NotTo = Find(OL.OlRuleConditionType.olConditionNotTo)
+            OnLocalMachine = Find(OL.OlRuleConditionType.olConditionLocalMachineOnly)
+            OnlyToMe = Find(OL.OlRuleConditionType.olConditionOnlyToMe)
+            OnOtherMachine = Find(OL.OlRuleConditionType.olConditionOtherMachine)
+            RecipientAddress = Find(OL.OlRuleConditionType.olConditionRecipientAddress)
+            SenderAddress = Find(OL.OlRuleConditionType.olConditionSenderAddress)
+            SenderInAddressList = Find(OL.OlRuleConditionType.olConditionSenderInAddressBook)
+            SentTo = Find(OL.OlRuleConditionType.olConditionSentTo)
+            Subject = Find(OL.OlRuleConditionType.olConditionSubject)
+            ToMe = Find(OL.OlRuleConditionType.olConditionTo)
+            ToOrCc = Find(OL.OlRuleConditionType.olConditionToOrCc)
         End Sub
 
         Private Function Find(t As OL.OlRuleConditionType) As RuleCondition
@@ -324,155 +341,32 @@ Namespace OutlookStandIn
             Return Items.GetEnumerator()
         End Function
 
+        ''' <summary>The conditions by kind, set in New.</summary>
         Public ReadOnly Property Account As OL.AccountRuleCondition Implements OL.RuleConditions.Account
-            Get
-                Return CType(Find(OL.OlRuleConditionType.olConditionAccount), AccountRuleCondition)
-            End Get
-        End Property
-
         Public ReadOnly Property AnyCategory As OL.RuleCondition Implements OL.RuleConditions.AnyCategory
-            Get
-                Return Find(OL.OlRuleConditionType.olConditionAnyCategory)
-            End Get
-        End Property
-
         Public ReadOnly Property Body As OL.TextRuleCondition Implements OL.RuleConditions.Body
-            Get
-                Return CType(Find(OL.OlRuleConditionType.olConditionBody), TextRuleCondition)
-            End Get
-        End Property
-
         Public ReadOnly Property BodyOrSubject As OL.TextRuleCondition Implements OL.RuleConditions.BodyOrSubject
-            Get
-                Return CType(Find(OL.OlRuleConditionType.olConditionBodyOrSubject), TextRuleCondition)
-            End Get
-        End Property
-
         Public ReadOnly Property Category As OL.CategoryRuleCondition Implements OL.RuleConditions.Category
-            Get
-                Return CType(Find(OL.OlRuleConditionType.olConditionCategory), CategoryRuleCondition)
-            End Get
-        End Property
-
         Public ReadOnly Property CC As OL.RuleCondition Implements OL.RuleConditions.CC
-            Get
-                Return Find(OL.OlRuleConditionType.olConditionCc)
-            End Get
-        End Property
-
         Public ReadOnly Property FormName As OL.FormNameRuleCondition Implements OL.RuleConditions.FormName
-            Get
-                Return CType(Find(OL.OlRuleConditionType.olConditionFormName), FormNameRuleCondition)
-            End Get
-        End Property
-
         Public ReadOnly Property From As OL.ToOrFromRuleCondition Implements OL.RuleConditions.From
-            Get
-                Return CType(Find(OL.OlRuleConditionType.olConditionFrom), ToOrFromRuleCondition)
-            End Get
-        End Property
-
         Public ReadOnly Property FromAnyRSSFeed As OL.RuleCondition Implements OL.RuleConditions.FromAnyRSSFeed
-            Get
-                Return Find(OL.OlRuleConditionType.olConditionFromAnyRssFeed)
-            End Get
-        End Property
-
         Public ReadOnly Property FromRssFeed As OL.FromRssFeedRuleCondition Implements OL.RuleConditions.FromRssFeed
-            Get
-                Return CType(Find(OL.OlRuleConditionType.olConditionFromRssFeed), FromRssFeedRuleCondition)
-            End Get
-        End Property
-
         Public ReadOnly Property HasAttachment As OL.RuleCondition Implements OL.RuleConditions.HasAttachment
-            Get
-                Return Find(OL.OlRuleConditionType.olConditionHasAttachment)
-            End Get
-        End Property
-
         Public ReadOnly Property Importance As OL.ImportanceRuleCondition Implements OL.RuleConditions.Importance
-            Get
-                Return CType(Find(OL.OlRuleConditionType.olConditionImportance), ImportanceRuleCondition)
-            End Get
-        End Property
-
         Public ReadOnly Property MeetingInviteOrUpdate As OL.RuleCondition Implements OL.RuleConditions.MeetingInviteOrUpdate
-            Get
-                Return Find(OL.OlRuleConditionType.olConditionMeetingInviteOrUpdate)
-            End Get
-        End Property
-
         Public ReadOnly Property MessageHeader As OL.TextRuleCondition Implements OL.RuleConditions.MessageHeader
-            Get
-                Return CType(Find(OL.OlRuleConditionType.olConditionMessageHeader), TextRuleCondition)
-            End Get
-        End Property
-
         Public ReadOnly Property NotTo As OL.RuleCondition Implements OL.RuleConditions.NotTo
-            Get
-                Return Find(OL.OlRuleConditionType.olConditionNotTo)
-            End Get
-        End Property
-
         Public ReadOnly Property OnLocalMachine As OL.RuleCondition Implements OL.RuleConditions.OnLocalMachine
-            Get
-                Return Find(OL.OlRuleConditionType.olConditionLocalMachineOnly)
-            End Get
-        End Property
-
         Public ReadOnly Property OnlyToMe As OL.RuleCondition Implements OL.RuleConditions.OnlyToMe
-            Get
-                Return Find(OL.OlRuleConditionType.olConditionOnlyToMe)
-            End Get
-        End Property
-
         Public ReadOnly Property OnOtherMachine As OL.RuleCondition Implements OL.RuleConditions.OnOtherMachine
-            Get
-                Return Find(OL.OlRuleConditionType.olConditionOtherMachine)
-            End Get
-        End Property
-
         Public ReadOnly Property RecipientAddress As OL.AddressRuleCondition Implements OL.RuleConditions.RecipientAddress
-            Get
-                Return CType(Find(OL.OlRuleConditionType.olConditionRecipientAddress), AddressRuleCondition)
-            End Get
-        End Property
-
         Public ReadOnly Property SenderAddress As OL.AddressRuleCondition Implements OL.RuleConditions.SenderAddress
-            Get
-                Return CType(Find(OL.OlRuleConditionType.olConditionSenderAddress), AddressRuleCondition)
-            End Get
-        End Property
-
         Public ReadOnly Property SenderInAddressList As OL.SenderInAddressListRuleCondition Implements OL.RuleConditions.SenderInAddressList
-            Get
-                Return CType(Find(OL.OlRuleConditionType.olConditionSenderInAddressBook), SenderInAddressListRuleCondition)
-            End Get
-        End Property
-
         Public ReadOnly Property SentTo As OL.ToOrFromRuleCondition Implements OL.RuleConditions.SentTo
-            Get
-                Return CType(Find(OL.OlRuleConditionType.olConditionSentTo), ToOrFromRuleCondition)
-            End Get
-        End Property
-
         Public ReadOnly Property Subject As OL.TextRuleCondition Implements OL.RuleConditions.Subject
-            Get
-                Return CType(Find(OL.OlRuleConditionType.olConditionSubject), TextRuleCondition)
-            End Get
-        End Property
-
         Public ReadOnly Property ToMe As OL.RuleCondition Implements OL.RuleConditions.ToMe
-            Get
-                Return Find(OL.OlRuleConditionType.olConditionTo)
-            End Get
-        End Property
-
         Public ReadOnly Property ToOrCc As OL.RuleCondition Implements OL.RuleConditions.ToOrCc
-            Get
-                Return Find(OL.OlRuleConditionType.olConditionToOrCc)
-            End Get
-        End Property
     End Class
 
     ''' <summary>A condition that is only on or off; the base of the conditions that hold a value.</summary>
@@ -482,8 +376,8 @@ Namespace OutlookStandIn
 
         Private ReadOnly m_type As OL.OlRuleConditionType
 
-        Friend Sub New(session As [NameSpace], type As OL.OlRuleConditionType)
-            MyBase.New(session)
+        Friend Sub New(session As [NameSpace], type As OL.OlRuleConditionType, Optional wordsName As String = Nothing, Optional wordsMissing As String = Nothing)
+            MyBase.New(session, wordsName, wordsMissing)
             m_type = type
         End Sub
 
@@ -540,45 +434,16 @@ Namespace OutlookStandIn
         Inherits RuleCondition
         Implements OL.TextRuleCondition
 
-        Private m_text As String()
-
         Friend Sub New(session As [NameSpace], type As OL.OlRuleConditionType)
-            MyBase.New(session, type)
+            MyBase.New(session, type, "text", "no text for " & type.ToString())
         End Sub
 
         Public Property Text As Object Implements OL.TextRuleCondition.Text
             Get
-                Return If(m_text Is Nothing, Nothing, m_text.Clone())
+                Return Words
             End Get
             Set(value As Object)
-                m_text = ToStrings(value)
-            End Set
-        End Property
-
-        Friend Overrides Function Missing() As String
-            Return If(HasText(m_text), "", "no text for " & TypeName)
-        End Function
-
-        Friend Overrides Sub WriteValues(e As XElement)
-            WriteStrings(e, "text", m_text)
-        End Sub
-
-        Friend Overrides Sub ReadValues(e As XElement)
-            m_text = ReadStrings(e, "text")
-        End Sub
-
-        Private ReadOnly Property TypeOf_ As OL.OlRuleConditionType Implements OL.TextRuleCondition.ConditionType
-            Get
-                Return ConditionType
-            End Get
-        End Property
-
-        Private Property OnOff As Boolean Implements OL.TextRuleCondition.Enabled
-            Get
-                Return Enabled
-            End Get
-            Set(value As Boolean)
-                Enabled = value
+                Words = value
             End Set
         End Property
     End Class
@@ -588,45 +453,16 @@ Namespace OutlookStandIn
         Inherits RuleCondition
         Implements OL.AddressRuleCondition
 
-        Private m_address As String()
-
         Friend Sub New(session As [NameSpace], type As OL.OlRuleConditionType)
-            MyBase.New(session, type)
+            MyBase.New(session, type, "address", "no address for " & type.ToString())
         End Sub
 
         Public Property Address As Object Implements OL.AddressRuleCondition.Address
             Get
-                Return If(m_address Is Nothing, Nothing, m_address.Clone())
+                Return Words
             End Get
             Set(value As Object)
-                m_address = ToStrings(value)
-            End Set
-        End Property
-
-        Friend Overrides Function Missing() As String
-            Return If(HasText(m_address), "", "no address for " & TypeName)
-        End Function
-
-        Friend Overrides Sub WriteValues(e As XElement)
-            WriteStrings(e, "address", m_address)
-        End Sub
-
-        Friend Overrides Sub ReadValues(e As XElement)
-            m_address = ReadStrings(e, "address")
-        End Sub
-
-        Private ReadOnly Property KindOf As OL.OlRuleConditionType Implements OL.AddressRuleCondition.ConditionType
-            Get
-                Return ConditionType
-            End Get
-        End Property
-
-        Private Property OnOff As Boolean Implements OL.AddressRuleCondition.Enabled
-            Get
-                Return Enabled
-            End Get
-            Set(value As Boolean)
-                Enabled = value
+                Words = value
             End Set
         End Property
     End Class
@@ -635,45 +471,16 @@ Namespace OutlookStandIn
         Inherits RuleCondition
         Implements OL.CategoryRuleCondition
 
-        Private m_categories As String()
-
         Friend Sub New(session As [NameSpace], type As OL.OlRuleConditionType)
-            MyBase.New(session, type)
+            MyBase.New(session, type, "categories", "no category")
         End Sub
 
         Public Property Categories As Object Implements OL.CategoryRuleCondition.Categories
             Get
-                Return If(m_categories Is Nothing, Nothing, m_categories.Clone())
+                Return Words
             End Get
             Set(value As Object)
-                m_categories = ToStrings(value)
-            End Set
-        End Property
-
-        Friend Overrides Function Missing() As String
-            Return If(HasText(m_categories), "", "no category")
-        End Function
-
-        Friend Overrides Sub WriteValues(e As XElement)
-            WriteStrings(e, "categories", m_categories)
-        End Sub
-
-        Friend Overrides Sub ReadValues(e As XElement)
-            m_categories = ReadStrings(e, "categories")
-        End Sub
-
-        Private ReadOnly Property KindOf As OL.OlRuleConditionType Implements OL.CategoryRuleCondition.ConditionType
-            Get
-                Return ConditionType
-            End Get
-        End Property
-
-        Private Property OnOff As Boolean Implements OL.CategoryRuleCondition.Enabled
-            Get
-                Return Enabled
-            End Get
-            Set(value As Boolean)
-                Enabled = value
+                Words = value
             End Set
         End Property
     End Class
@@ -682,45 +489,16 @@ Namespace OutlookStandIn
         Inherits RuleCondition
         Implements OL.FormNameRuleCondition
 
-        Private m_formName As String()
-
         Friend Sub New(session As [NameSpace], type As OL.OlRuleConditionType)
-            MyBase.New(session, type)
+            MyBase.New(session, type, "formName", "no form name")
         End Sub
 
         Public Property FormName As Object Implements OL.FormNameRuleCondition.FormName
             Get
-                Return If(m_formName Is Nothing, Nothing, m_formName.Clone())
+                Return Words
             End Get
             Set(value As Object)
-                m_formName = ToStrings(value)
-            End Set
-        End Property
-
-        Friend Overrides Function Missing() As String
-            Return If(HasText(m_formName), "", "no form name")
-        End Function
-
-        Friend Overrides Sub WriteValues(e As XElement)
-            WriteStrings(e, "formName", m_formName)
-        End Sub
-
-        Friend Overrides Sub ReadValues(e As XElement)
-            m_formName = ReadStrings(e, "formName")
-        End Sub
-
-        Private ReadOnly Property KindOf As OL.OlRuleConditionType Implements OL.FormNameRuleCondition.ConditionType
-            Get
-                Return ConditionType
-            End Get
-        End Property
-
-        Private Property OnOff As Boolean Implements OL.FormNameRuleCondition.Enabled
-            Get
-                Return Enabled
-            End Get
-            Set(value As Boolean)
-                Enabled = value
+                Words = value
             End Set
         End Property
     End Class
@@ -729,45 +507,16 @@ Namespace OutlookStandIn
         Inherits RuleCondition
         Implements OL.FromRssFeedRuleCondition
 
-        Private m_feeds As String()
-
         Friend Sub New(session As [NameSpace], type As OL.OlRuleConditionType)
-            MyBase.New(session, type)
+            MyBase.New(session, type, "feeds", "no RSS feed")
         End Sub
 
         Public Property FromRssFeed As Object Implements OL.FromRssFeedRuleCondition.FromRssFeed
             Get
-                Return If(m_feeds Is Nothing, Nothing, m_feeds.Clone())
+                Return Words
             End Get
             Set(value As Object)
-                m_feeds = ToStrings(value)
-            End Set
-        End Property
-
-        Friend Overrides Function Missing() As String
-            Return If(HasText(m_feeds), "", "no RSS feed")
-        End Function
-
-        Friend Overrides Sub WriteValues(e As XElement)
-            WriteStrings(e, "feeds", m_feeds)
-        End Sub
-
-        Friend Overrides Sub ReadValues(e As XElement)
-            m_feeds = ReadStrings(e, "feeds")
-        End Sub
-
-        Private ReadOnly Property KindOf As OL.OlRuleConditionType Implements OL.FromRssFeedRuleCondition.ConditionType
-            Get
-                Return ConditionType
-            End Get
-        End Property
-
-        Private Property OnOff As Boolean Implements OL.FromRssFeedRuleCondition.Enabled
-            Get
-                Return Enabled
-            End Get
-            Set(value As Boolean)
-                Enabled = value
+                Words = value
             End Set
         End Property
     End Class
@@ -790,21 +539,6 @@ Namespace OutlookStandIn
         Friend Overrides Sub ReadValues(e As XElement)
             If e.<importance>.Any() Then Importance = CType([Enum].Parse(GetType(OL.OlImportance), e.<importance>.Value), OL.OlImportance)
         End Sub
-
-        Private ReadOnly Property KindOf As OL.OlRuleConditionType Implements OL.ImportanceRuleCondition.ConditionType
-            Get
-                Return ConditionType
-            End Get
-        End Property
-
-        Private Property OnOff As Boolean Implements OL.ImportanceRuleCondition.Enabled
-            Get
-                Return Enabled
-            End Get
-            Set(value As Boolean)
-                Enabled = value
-            End Set
-        End Property
     End Class
 
     Public Class AccountRuleCondition
@@ -829,21 +563,6 @@ Namespace OutlookStandIn
             Dim name As String = e.<account>.Value
             If name IsNot Nothing Then Account = Session.AccountList.FirstOrDefault(Function(a) String.Equals(a.DisplayName, name, StringComparison.OrdinalIgnoreCase))
         End Sub
-
-        Private ReadOnly Property KindOf As OL.OlRuleConditionType Implements OL.AccountRuleCondition.ConditionType
-            Get
-                Return ConditionType
-            End Get
-        End Property
-
-        Private Property OnOff As Boolean Implements OL.AccountRuleCondition.Enabled
-            Get
-                Return Enabled
-            End Get
-            Set(value As Boolean)
-                Enabled = value
-            End Set
-        End Property
     End Class
 
     Public Class SenderInAddressListRuleCondition
@@ -868,21 +587,6 @@ Namespace OutlookStandIn
             Dim name As String = e.<addressList>.Value
             If name IsNot Nothing Then AddressList = Session.AddressListList.FirstOrDefault(Function(a) String.Equals(a.Name, name, StringComparison.OrdinalIgnoreCase))
         End Sub
-
-        Private ReadOnly Property KindOf As OL.OlRuleConditionType Implements OL.SenderInAddressListRuleCondition.ConditionType
-            Get
-                Return ConditionType
-            End Get
-        End Property
-
-        Private Property OnOff As Boolean Implements OL.SenderInAddressListRuleCondition.Enabled
-            Get
-                Return Enabled
-            End Get
-            Set(value As Boolean)
-                Enabled = value
-            End Set
-        End Property
     End Class
 
     ''' <summary>From and sent-to people.</summary>
@@ -890,44 +594,15 @@ Namespace OutlookStandIn
         Inherits RuleCondition
         Implements OL.ToOrFromRuleCondition
 
-        Private m_recipients As Recipients
-
         Friend Sub New(session As [NameSpace], type As OL.OlRuleConditionType)
             MyBase.New(session, type)
-            m_recipients = New Recipients(session)
+            People = New Recipients(session)
         End Sub
 
         Public ReadOnly Property Recipients As OL.Recipients Implements OL.ToOrFromRuleCondition.Recipients
             Get
-                Return m_recipients
+                Return People
             End Get
-        End Property
-
-        Friend Overrides Function Missing() As String
-            Return If(m_recipients.Count = 0, "no people for " & TypeName, "")
-        End Function
-
-        Friend Overrides Sub WriteValues(e As XElement)
-            e.Add(m_recipients.List.Select(Function(r) r.ToXml()))
-        End Sub
-
-        Friend Overrides Sub ReadValues(e As XElement)
-            m_recipients = ReadRecipients(Session, e)
-        End Sub
-
-        Private ReadOnly Property KindOf As OL.OlRuleConditionType Implements OL.ToOrFromRuleCondition.ConditionType
-            Get
-                Return ConditionType
-            End Get
-        End Property
-
-        Private Property OnOff As Boolean Implements OL.ToOrFromRuleCondition.Enabled
-            Get
-                Return Enabled
-            End Get
-            Set(value As Boolean)
-                Enabled = value
-            End Set
         End Property
     End Class
 
@@ -942,6 +617,23 @@ Namespace OutlookStandIn
                 Items.Add(RuleAction.Make(session, t))
             Next
             Items.RemoveAt(0)
+            AssignToCategory = Find(OL.OlRuleActionType.olRuleActionAssignToCategory)
+            CC = Find(OL.OlRuleActionType.olRuleActionCcMessage)
+            ClearCategories = Find(OL.OlRuleActionType.olRuleActionClearCategories)
+            CopyToFolder = Find(OL.OlRuleActionType.olRuleActionCopyToFolder)
+            Delete = Find(OL.OlRuleActionType.olRuleActionDelete)
+            DeletePermanently = Find(OL.OlRuleActionType.olRuleActionDeletePermanently)
+            DesktopAlert = Find(OL.OlRuleActionType.olRuleActionDesktopAlert)
+            Forward = Find(OL.OlRuleActionType.olRuleActionForward)
+            ForwardAsAttachment = Find(OL.OlRuleActionType.olRuleActionForwardAsAttachment)
+            MarkAsTask = Find(OL.OlRuleActionType.olRuleActionMarkAsTask)
+            MoveToFolder = Find(OL.OlRuleActionType.olRuleActionMoveToFolder)
+            NewItemAlert = Find(OL.OlRuleActionType.olRuleActionNewItemAlert)
+            NotifyDelivery = Find(OL.OlRuleActionType.olRuleActionNotifyDelivery)
+            NotifyRead = Find(OL.OlRuleActionType.olRuleActionNotifyRead)
+            PlaySound = Find(OL.OlRuleActionType.olRuleActionPlaySound)
+            Redirect = Find(OL.OlRuleActionType.olRuleActionRedirect)
+            [Stop] = Find(OL.OlRuleActionType.olRuleActionStop)
         End Sub
 
         Private Function Find(t As OL.OlRuleActionType) As RuleAction
@@ -971,107 +663,24 @@ Namespace OutlookStandIn
             Return Items.GetEnumerator()
         End Function
 
+        ''' <summary>The actions by kind, set in New.</summary>
         Public ReadOnly Property AssignToCategory As OL.AssignToCategoryRuleAction Implements OL.RuleActions.AssignToCategory
-            Get
-                Return CType(Find(OL.OlRuleActionType.olRuleActionAssignToCategory), AssignToCategoryRuleAction)
-            End Get
-        End Property
-
         Public ReadOnly Property CC As OL.SendRuleAction Implements OL.RuleActions.CC
-            Get
-                Return CType(Find(OL.OlRuleActionType.olRuleActionCcMessage), SendRuleAction)
-            End Get
-        End Property
-
         Public ReadOnly Property ClearCategories As OL.RuleAction Implements OL.RuleActions.ClearCategories
-            Get
-                Return CType(Find(OL.OlRuleActionType.olRuleActionClearCategories), RuleAction)
-            End Get
-        End Property
-
         Public ReadOnly Property CopyToFolder As OL.MoveOrCopyRuleAction Implements OL.RuleActions.CopyToFolder
-            Get
-                Return CType(Find(OL.OlRuleActionType.olRuleActionCopyToFolder), MoveOrCopyRuleAction)
-            End Get
-        End Property
-
         Public ReadOnly Property Delete As OL.RuleAction Implements OL.RuleActions.Delete
-            Get
-                Return CType(Find(OL.OlRuleActionType.olRuleActionDelete), RuleAction)
-            End Get
-        End Property
-
         Public ReadOnly Property DeletePermanently As OL.RuleAction Implements OL.RuleActions.DeletePermanently
-            Get
-                Return CType(Find(OL.OlRuleActionType.olRuleActionDeletePermanently), RuleAction)
-            End Get
-        End Property
-
         Public ReadOnly Property DesktopAlert As OL.RuleAction Implements OL.RuleActions.DesktopAlert
-            Get
-                Return CType(Find(OL.OlRuleActionType.olRuleActionDesktopAlert), RuleAction)
-            End Get
-        End Property
-
         Public ReadOnly Property Forward As OL.SendRuleAction Implements OL.RuleActions.Forward
-            Get
-                Return CType(Find(OL.OlRuleActionType.olRuleActionForward), SendRuleAction)
-            End Get
-        End Property
-
         Public ReadOnly Property ForwardAsAttachment As OL.SendRuleAction Implements OL.RuleActions.ForwardAsAttachment
-            Get
-                Return CType(Find(OL.OlRuleActionType.olRuleActionForwardAsAttachment), SendRuleAction)
-            End Get
-        End Property
-
         Public ReadOnly Property MarkAsTask As OL.MarkAsTaskRuleAction Implements OL.RuleActions.MarkAsTask
-            Get
-                Return CType(Find(OL.OlRuleActionType.olRuleActionMarkAsTask), MarkAsTaskRuleAction)
-            End Get
-        End Property
-
         Public ReadOnly Property MoveToFolder As OL.MoveOrCopyRuleAction Implements OL.RuleActions.MoveToFolder
-            Get
-                Return CType(Find(OL.OlRuleActionType.olRuleActionMoveToFolder), MoveOrCopyRuleAction)
-            End Get
-        End Property
-
         Public ReadOnly Property NewItemAlert As OL.NewItemAlertRuleAction Implements OL.RuleActions.NewItemAlert
-            Get
-                Return CType(Find(OL.OlRuleActionType.olRuleActionNewItemAlert), NewItemAlertRuleAction)
-            End Get
-        End Property
-
         Public ReadOnly Property NotifyDelivery As OL.RuleAction Implements OL.RuleActions.NotifyDelivery
-            Get
-                Return CType(Find(OL.OlRuleActionType.olRuleActionNotifyDelivery), RuleAction)
-            End Get
-        End Property
-
         Public ReadOnly Property NotifyRead As OL.RuleAction Implements OL.RuleActions.NotifyRead
-            Get
-                Return CType(Find(OL.OlRuleActionType.olRuleActionNotifyRead), RuleAction)
-            End Get
-        End Property
-
         Public ReadOnly Property PlaySound As OL.PlaySoundRuleAction Implements OL.RuleActions.PlaySound
-            Get
-                Return CType(Find(OL.OlRuleActionType.olRuleActionPlaySound), PlaySoundRuleAction)
-            End Get
-        End Property
-
         Public ReadOnly Property Redirect As OL.SendRuleAction Implements OL.RuleActions.Redirect
-            Get
-                Return CType(Find(OL.OlRuleActionType.olRuleActionRedirect), SendRuleAction)
-            End Get
-        End Property
-
         Public ReadOnly Property [Stop] As OL.RuleAction Implements OL.RuleActions.[Stop]
-            Get
-                Return CType(Find(OL.OlRuleActionType.olRuleActionStop), RuleAction)
-            End Get
-        End Property
     End Class
 
     ''' <summary>An action that is only on or off; the base of the actions that hold a value.</summary>
@@ -1081,8 +690,8 @@ Namespace OutlookStandIn
 
         Private ReadOnly m_type As OL.OlRuleActionType
 
-        Friend Sub New(session As [NameSpace], type As OL.OlRuleActionType)
-            MyBase.New(session)
+        Friend Sub New(session As [NameSpace], type As OL.OlRuleActionType, Optional wordsName As String = Nothing, Optional wordsMissing As String = Nothing)
+            MyBase.New(session, wordsName, wordsMissing)
             m_type = type
         End Sub
 
@@ -1133,44 +742,15 @@ Namespace OutlookStandIn
         Inherits RuleAction
         Implements OL.SendRuleAction
 
-        Private m_recipients As Recipients
-
         Friend Sub New(session As [NameSpace], type As OL.OlRuleActionType)
             MyBase.New(session, type)
-            m_recipients = New Recipients(session)
+            People = New Recipients(session)
         End Sub
 
         Public ReadOnly Property Recipients As OL.Recipients Implements OL.SendRuleAction.Recipients
             Get
-                Return m_recipients
+                Return People
             End Get
-        End Property
-
-        Friend Overrides Function Missing() As String
-            Return If(m_recipients.Count = 0, "no people for " & TypeName, "")
-        End Function
-
-        Friend Overrides Sub WriteValues(e As XElement)
-            e.Add(m_recipients.List.Select(Function(r) r.ToXml()))
-        End Sub
-
-        Friend Overrides Sub ReadValues(e As XElement)
-            m_recipients = ReadRecipients(Session, e)
-        End Sub
-
-        Private ReadOnly Property KindOf As OL.OlRuleActionType Implements OL.SendRuleAction.ActionType
-            Get
-                Return ActionType
-            End Get
-        End Property
-
-        Private Property OnOff As Boolean Implements OL.SendRuleAction.Enabled
-            Get
-                Return Enabled
-            End Get
-            Set(value As Boolean)
-                Enabled = value
-            End Set
         End Property
     End Class
 
@@ -1208,66 +788,22 @@ Namespace OutlookStandIn
             Next
             Folder = f
         End Sub
-
-        Private ReadOnly Property KindOf As OL.OlRuleActionType Implements OL.MoveOrCopyRuleAction.ActionType
-            Get
-                Return ActionType
-            End Get
-        End Property
-
-        Private Property OnOff As Boolean Implements OL.MoveOrCopyRuleAction.Enabled
-            Get
-                Return Enabled
-            End Get
-            Set(value As Boolean)
-                Enabled = value
-            End Set
-        End Property
     End Class
 
     Public Class AssignToCategoryRuleAction
         Inherits RuleAction
         Implements OL.AssignToCategoryRuleAction
 
-        Private m_categories As String()
-
         Friend Sub New(session As [NameSpace], type As OL.OlRuleActionType)
-            MyBase.New(session, type)
+            MyBase.New(session, type, "categories", "no category to assign")
         End Sub
 
         Public Property Categories As Object Implements OL.AssignToCategoryRuleAction.Categories
             Get
-                Return If(m_categories Is Nothing, Nothing, m_categories.Clone())
+                Return Words
             End Get
             Set(value As Object)
-                m_categories = ToStrings(value)
-            End Set
-        End Property
-
-        Friend Overrides Function Missing() As String
-            Return If(HasText(m_categories), "", "no category to assign")
-        End Function
-
-        Friend Overrides Sub WriteValues(e As XElement)
-            WriteStrings(e, "categories", m_categories)
-        End Sub
-
-        Friend Overrides Sub ReadValues(e As XElement)
-            m_categories = ReadStrings(e, "categories")
-        End Sub
-
-        Private ReadOnly Property KindOf As OL.OlRuleActionType Implements OL.AssignToCategoryRuleAction.ActionType
-            Get
-                Return ActionType
-            End Get
-        End Property
-
-        Private Property OnOff As Boolean Implements OL.AssignToCategoryRuleAction.Enabled
-            Get
-                Return Enabled
-            End Get
-            Set(value As Boolean)
-                Enabled = value
+                Words = value
             End Set
         End Property
     End Class
@@ -1293,21 +829,6 @@ Namespace OutlookStandIn
             If e.<flagTo>.Any() Then FlagTo = e.<flagTo>.Value
             If e.<markInterval>.Any() Then MarkInterval = CType(CInt(e.<markInterval>.Value), OL.OlMarkInterval)
         End Sub
-
-        Private ReadOnly Property KindOf As OL.OlRuleActionType Implements OL.MarkAsTaskRuleAction.ActionType
-            Get
-                Return ActionType
-            End Get
-        End Property
-
-        Private Property OnOff As Boolean Implements OL.MarkAsTaskRuleAction.Enabled
-            Get
-                Return Enabled
-            End Get
-            Set(value As Boolean)
-                Enabled = value
-            End Set
-        End Property
     End Class
 
     Public Class NewItemAlertRuleAction
@@ -1331,21 +852,6 @@ Namespace OutlookStandIn
         Friend Overrides Sub ReadValues(e As XElement)
             Text = e.<text>.Value
         End Sub
-
-        Private ReadOnly Property KindOf As OL.OlRuleActionType Implements OL.NewItemAlertRuleAction.ActionType
-            Get
-                Return ActionType
-            End Get
-        End Property
-
-        Private Property OnOff As Boolean Implements OL.NewItemAlertRuleAction.Enabled
-            Get
-                Return Enabled
-            End Get
-            Set(value As Boolean)
-                Enabled = value
-            End Set
-        End Property
     End Class
 
     Public Class PlaySoundRuleAction
@@ -1369,21 +875,6 @@ Namespace OutlookStandIn
         Friend Overrides Sub ReadValues(e As XElement)
             FilePath = e.<filePath>.Value
         End Sub
-
-        Private ReadOnly Property KindOf As OL.OlRuleActionType Implements OL.PlaySoundRuleAction.ActionType
-            Get
-                Return ActionType
-            End Get
-        End Property
-
-        Private Property OnOff As Boolean Implements OL.PlaySoundRuleAction.Enabled
-            Get
-                Return Enabled
-            End Get
-            Set(value As Boolean)
-                Enabled = value
-            End Set
-        End Property
     End Class
 
 End Namespace

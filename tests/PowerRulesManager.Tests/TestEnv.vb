@@ -121,6 +121,7 @@ Friend NotInheritable Class Answerer
     Private WithEvents m_timer As New Timer With {.Interval = 50}
     Private ReadOnly m_answer As Action(Of Form)
     Private ReadOnly m_done As New HashSet(Of Form)
+    Private m_failure As Exception
     Public ReadOnly Seen As New List(Of String)
 
     Public Sub New(answer As Action(Of Form))
@@ -158,13 +159,20 @@ Friend NotInheritable Class Answerer
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
             If f.Modal AndAlso f.Visible AndAlso m_done.Add(f) Then
                 Seen.Add(Said(f))
-                m_answer(f)
+                Try
+                    m_answer(f)
+                Catch ex As Exception
+                    ' A failed answer closes the dialog, so the run goes on and Dispose reports it.
+                    If m_failure Is Nothing Then m_failure = ex
+                    f.Close()
+                End Try
             End If
         Next
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         m_timer.Dispose()
+        If m_failure IsNot Nothing Then Throw New InvalidOperationException("A dialog could not be answered: " & m_failure.Message, m_failure)
     End Sub
 
 End Class
