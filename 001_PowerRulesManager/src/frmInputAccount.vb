@@ -2,68 +2,47 @@ Option Strict Off
 Option Explicit On
 
 Imports Microsoft.Office.Interop
-Imports ElnetoShared.CYSUtil
 
-''' <summary>
-''' Picks one account from Accounts. OK gives the choice in CurrentAccount; OK with nothing
-''' chosen is refused.
-''' </summary>
+''' <summary>Picks one account from Accounts. OK gives the choice in CurrentAccount.</summary>
 Public Class frmInputAccount
+    Inherits frmInputOne
 
-    Private m_accounts As Outlook.Accounts
-    Private m_currentAccount As Outlook.Account
-    ''' <summary>The account shown on each line of lstItems.</summary>
-    Private m_listed As New List(Of Outlook.Account)
+    Private m_list As Outlook.Accounts
+
+    Public Sub New()
+        Me.Name = "frmInputAccount"
+        Me.Text = "Account"
+        lblPrompt.Text = "Choose an account:"
+    End Sub
 
     Public WriteOnly Property Accounts() As Outlook.Accounts
         Set(ByVal value As Outlook.Accounts)
-            m_accounts = value
+            m_list = value
         End Set
     End Property
 
     Public Property CurrentAccount() As Outlook.Account
         Get
-            Return m_currentAccount
+            Return m_chosen
         End Get
         Set(ByVal value As Outlook.Account)
-            m_currentAccount = value
+            m_chosen = value
         End Set
     End Property
 
-    Private Sub frmInputAccount_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        On Error GoTo ErrHandler
-
-        YSUtil_SetTheme(Me)
-
-        Dim acct As Outlook.Account
+    Protected Overrides Function Items() As IEnumerable(Of Object)
         ' Outlook collections are 1-based.
-        For i As Integer = 1 To m_accounts.Count
-            acct = m_accounts.Item(i)
-            m_listed.Add(acct)
-            lstItems.Items.Add(acct.DisplayName)
-            If m_currentAccount IsNot Nothing AndAlso acct.DisplayName = m_currentAccount.DisplayName Then
-                lstItems.SelectedIndex = lstItems.Items.Count - 1
-            End If
-        Next i
+        Return Enumerable.Range(1, m_list.Count).Select(Function(i) CObj(m_list.Item(i)))
+    End Function
 
-        Exit Sub
+    Protected Overrides Function ItemName(ByVal item As Object) As String
+        Return CType(item, Outlook.Account).DisplayName
+    End Function
 
-ErrHandler:
-        YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, "PowerRulesManager.frmInputAccount.Load")
-    End Sub
-
-    Private Sub cmdOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdOK.Click
-        If lstItems.SelectedIndex < 0 Then
-            MsgBox("Choose an account first.", MsgBoxStyle.OkOnly, "Power Rules Manager")
-            Exit Sub
-        End If
-        m_currentAccount = m_listed(lstItems.SelectedIndex)
-        Me.DialogResult = System.Windows.Forms.DialogResult.OK
-        Me.Close()
-    End Sub
-
-    Private Sub lstItems_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstItems.DoubleClick
-        If lstItems.SelectedIndex >= 0 Then cmdOK.PerformClick()
-    End Sub
+    Protected Overrides ReadOnly Property ItemKind() As String
+        Get
+            Return "frmInputAccount0"
+        End Get
+    End Property
 
 End Class

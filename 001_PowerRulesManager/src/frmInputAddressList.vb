@@ -2,68 +2,47 @@ Option Strict Off
 Option Explicit On
 
 Imports Microsoft.Office.Interop
-Imports ElnetoShared.CYSUtil
 
-''' <summary>
-''' Picks one address list from AddressLists. OK gives the choice in RuleAddressList; OK with
-''' nothing chosen is refused.
-''' </summary>
+''' <summary>Picks one address list from AddressLists. OK gives the choice in RuleAddressList.</summary>
 Public Class frmInputAddressList
+    Inherits frmInputOne
 
-    Private m_addressLists As Outlook.AddressLists
-    Private m_ruleAddressList As Outlook.AddressList
-    ''' <summary>The address list shown on each line of lstItems.</summary>
-    Private m_listed As New List(Of Outlook.AddressList)
+    Private m_list As Outlook.AddressLists
+
+    Public Sub New()
+        Me.Name = "frmInputAddressList"
+        Me.Text = "Address List"
+        lblPrompt.Text = "Choose an address list:"
+    End Sub
 
     Public WriteOnly Property AddressLists() As Outlook.AddressLists
         Set(ByVal value As Outlook.AddressLists)
-            m_addressLists = value
+            m_list = value
         End Set
     End Property
 
     Public Property RuleAddressList() As Outlook.AddressList
         Get
-            Return m_ruleAddressList
+            Return m_chosen
         End Get
         Set(ByVal value As Outlook.AddressList)
-            m_ruleAddressList = value
+            m_chosen = value
         End Set
     End Property
 
-    Private Sub frmInputAddressList_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        On Error GoTo ErrHandler
-
-        YSUtil_SetTheme(Me)
-
-        Dim al As Outlook.AddressList
+    Protected Overrides Function Items() As IEnumerable(Of Object)
         ' Outlook collections are 1-based.
-        For i As Integer = 1 To m_addressLists.Count
-            al = m_addressLists.Item(i)
-            m_listed.Add(al)
-            lstItems.Items.Add(al.Name)
-            If m_ruleAddressList IsNot Nothing AndAlso al.Name = m_ruleAddressList.Name Then
-                lstItems.SelectedIndex = lstItems.Items.Count - 1
-            End If
-        Next i
+        Return Enumerable.Range(1, m_list.Count).Select(Function(i) CObj(m_list.Item(i)))
+    End Function
 
-        Exit Sub
+    Protected Overrides Function ItemName(ByVal item As Object) As String
+        Return CType(item, Outlook.AddressList).Name
+    End Function
 
-ErrHandler:
-        YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, "PowerRulesManager.frmInputAddressList.Load")
-    End Sub
-
-    Private Sub cmdOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdOK.Click
-        If lstItems.SelectedIndex < 0 Then
-            MsgBox("Choose an address list first.", MsgBoxStyle.OkOnly, "Power Rules Manager")
-            Exit Sub
-        End If
-        m_ruleAddressList = m_listed(lstItems.SelectedIndex)
-        Me.DialogResult = System.Windows.Forms.DialogResult.OK
-        Me.Close()
-    End Sub
-
-    Private Sub lstItems_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstItems.DoubleClick
-        If lstItems.SelectedIndex >= 0 Then cmdOK.PerformClick()
-    End Sub
+    Protected Overrides ReadOnly Property ItemKind() As String
+        Get
+            Return "frmInputAddressList0"
+        End Get
+    End Property
 
 End Class

@@ -1,5 +1,5 @@
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
-Partial Class frmInputAddressList
+Partial Class frmInputOne
     Inherits System.Windows.Forms.Form
 
     'Form overrides dispose to clean up the component list.
@@ -35,7 +35,6 @@ Partial Class frmInputAddressList
         Me.lblPrompt.Name = "lblPrompt"
         Me.lblPrompt.Size = New System.Drawing.Size(200, 13)
         Me.lblPrompt.TabIndex = 0
-        Me.lblPrompt.Text = "Choose an address list:"
         '
         'lstItems
         '
@@ -65,7 +64,7 @@ Partial Class frmInputAddressList
         Me.cmdCancel.Text = "&Cancel"
         Me.cmdCancel.UseVisualStyleBackColor = True
         '
-        'frmInputAddressList
+        'frmInputOne
         '
         Me.AcceptButton = Me.cmdOK
         Me.AutoScaleDimensions = New System.Drawing.SizeF(96.0!, 96.0!)
@@ -79,10 +78,9 @@ Partial Class frmInputAddressList
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
         Me.MaximizeBox = False
         Me.MinimizeBox = False
-        Me.Name = "frmInputAddressList"
+        Me.Name = "frmInputOne"
         Me.ShowInTaskbar = False
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
-        Me.Text = "Address List"
         Me.ResumeLayout(False)
         Me.PerformLayout()
 
