@@ -68,8 +68,9 @@ Public Class RuleEditTests
     ''' <summary>A left click on the given character of the description (caret moves there, then MouseUp).</summary>
     Private Shared Sub ClickAt(f As frmRuleEdit, index As Integer)
         Dim box As RichTextBoxEx.RichTextBoxEx = f.rtfExRuleAsText
-        Dim p As Point = box.rtb.GetPositionFromCharIndex(index)
         box.rtb.Select(index, 0)
+        box.rtb.ScrollToCaret()
+        Dim p As Point = box.rtb.GetPositionFromCharIndex(index)
         Dim e As New MouseEventArgs(MouseButtons.Left, 1, p.X + 1, p.Y + 2, 0)
         GetType(Control).GetMethod("OnMouseUp", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(box.rtb, {e})
         Application.DoEvents()
