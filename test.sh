@@ -10,7 +10,8 @@ out=$(mktemp)
 # Each run starts with its own home: settings, saved rules, logs and backups.
 export HOME=$(mktemp -d)
 set +e
-run_x mono "$runner" tests/PowerRulesManager.Tests/bin/Debug/net48/PowerRulesManager.Tests.dll -parallel none "$@" 2>&1 | tee "$out"
+# A test stuck on a dialog nobody answers ends the run instead of holding it.
+run_x timeout 1200 mono "$runner" tests/PowerRulesManager.Tests/bin/Debug/net48/PowerRulesManager.Tests.dll -parallel none "$@" 2>&1 | tee "$out"
 rc=${PIPESTATUS[0]}
 set -e
 # xunit's summary as the plain closing line: "N passed, N failed".
