@@ -5,7 +5,7 @@ Imports PowerRulesManager
 Imports Xunit
 Imports Outlook = Microsoft.Office.Interop.Outlook
 
-''' <summary>What the grid tests share: reopening without a fresh start, header clicks, column text.</summary>
+''' <summary>What the grid tests share: reopening without a fresh start, header clicks, settings.</summary>
 Friend Module GridTestSteps
 
     ''' <summary>Opens the grid again as the user would the next time, keeping rules and settings.</summary>
@@ -21,11 +21,6 @@ Friend Module GridTestSteps
         Dim args As New DataGridViewCellMouseEventArgs(col - 1, -1, 5, 5, New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0))
         GetType(DataGridView).GetMethod("OnColumnHeaderMouseClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(view, {args})
     End Sub
-
-    ''' <summary>The text of grid column col in the data rows, top to bottom.</summary>
-    Friend Function Column(grid As frmGridRules, col As Integer) As String()
-        Return Enumerable.Range(1, grid.grdRules.Rows.Count - 1).Select(Function(r) CStr(grid.grdRules(r, col))).ToArray()
-    End Function
 
     Friend Function Setting(key As String) As String
         Return GetSetting(CYSUtil.YSUtil_GetAppTitle(), Section, key, "")

@@ -110,17 +110,9 @@ Public Class RuleEditTests
         Answerer.Click(f, "OK")
     End Sub
 
-    ''' <summary>The grid row showing the named rule, or -1.</summary>
-    Private Shared Function Row(grid As frmGridRules, name As String) As Integer
-        For r As Integer = grid.grdRules.Rows.Fixed To grid.grdRules.Rows.Count - 1
-            If CStr(grid.grdRules(r, 3)) = name Then Return r
-        Next
-        Return -1
-    End Function
-
     ''' <summary>Selects the named rule's row and presses Edit.</summary>
     Private Shared Function EditRule(grid As frmGridRules, name As String) As frmRuleEdit
-        grid.grdRules.Row = Row(grid, name)
+        grid.grdRules.Row = RowOf(grid, name)
         grid.RibbonButtonEdit.PerformClick()
         Return Editor()
     End Function
@@ -156,7 +148,7 @@ Public Class RuleEditTests
         ed.cmdOK.PerformClick()
         Application.DoEvents()
         Assert.False(ed.Visible)
-        Assert.True(Row(grid, "Invoices") > 0)
+        Assert.True(RowOf(grid, "Invoices") > 0)
         grid.RibbonButtonSaveAll.PerformClick()
         Dim saved As Outlook.Rule = SavedRules().Item("Invoices")
         Assert.Equal({"invoice"}, saved.Conditions.Subject.Text)
@@ -228,7 +220,7 @@ Public Class RuleEditTests
 
     <Fact> Public Sub EditRuleChangesValuesAndInsertsException()
         Dim grid As frmGridRules = OpenGrid("Alpha", "Beta")
-        grid.grdRules.Row = Row(grid, "Beta")
+        grid.grdRules.Row = RowOf(grid, "Beta")
         GetType(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid.grdRules, {EventArgs.Empty})
         Dim ed As frmRuleEdit = Editor()
         Assert.Equal("Beta", ed.txtName.Text)

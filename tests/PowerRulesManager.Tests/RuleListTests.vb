@@ -7,17 +7,6 @@ Imports Xunit
 ''' <summary>Jobs 8, 9, 11 and 17: delete, reorder, find/replace and run the rules of the grid.</summary>
 Public Class RuleListTests
 
-    Private Shared Function NameAt(grid As frmGridRules, row As Integer) As String
-        Return CStr(grid.grdRules(row, 3))
-    End Function
-
-    Private Shared Function RowOf(grid As frmGridRules, name As String) As Integer
-        For i As Integer = 1 To grid.grdRules.Rows.Count - 1
-            If NameAt(grid, i) = name Then Return i
-        Next
-        Return -1
-    End Function
-
     Private Shared Sub SelectRows(grid As frmGridRules, ParamArray rows() As Integer)
         grid.grdRules.Row = rows(0)
         For Each r As Integer In rows
@@ -46,7 +35,7 @@ Public Class RuleListTests
             grid.RibbonButtonDelete.PerformClick()
         End Using
         Assert.Equal({"Beta", "Delta"}, SavedNames())
-        Assert.Equal({"Beta", "Delta"}, {NameAt(grid, 1), NameAt(grid, 2)})
+        Assert.Equal({"Beta", "Delta"}, Column(grid, 3))
 
         ' The Delete key on the grid does the same.
         grid.grdRules.Row = RowOf(grid, "Delta")
@@ -72,23 +61,23 @@ Public Class RuleListTests
         Dim grid As frmGridRules = OpenGrid("Alpha", "Beta", "Gamma")
         grid.grdRules.Row = 1
         grid.RibbonButtonMoveDown.PerformClick()
-        Assert.Equal({"Beta", "Alpha", "Gamma"}, {NameAt(grid, 1), NameAt(grid, 2), NameAt(grid, 3)})
+        Assert.Equal({"Beta", "Alpha", "Gamma"}, Column(grid, 3))
         Assert.Equal(2, grid.grdRules.Row)
         grid.grdRules.Row = 3
         grid.RibbonButtonMoveUp.PerformClick()
-        Assert.Equal({"Beta", "Gamma", "Alpha"}, {NameAt(grid, 1), NameAt(grid, 2), NameAt(grid, 3)})
+        Assert.Equal({"Beta", "Gamma", "Alpha"}, Column(grid, 3))
         ' The first row cannot go up, the last cannot go down.
         grid.grdRules.Row = 1
         grid.RibbonButtonMoveUp.PerformClick()
         grid.grdRules.Row = 3
         grid.RibbonButtonMoveDown.PerformClick()
-        Assert.Equal({"Beta", "Gamma", "Alpha"}, {NameAt(grid, 1), NameAt(grid, 2), NameAt(grid, 3)})
+        Assert.Equal({"Beta", "Gamma", "Alpha"}, Column(grid, 3))
         Assert.True(grid.RibbonButtonSaveAll.Enabled)
 
         grid.RibbonButtonSetExecutionOrder.PerformClick()
         grid.RibbonButtonSaveAll.PerformClick()
         Assert.Equal({"Beta", "Gamma", "Alpha"}, SavedNames())
-        Assert.Equal({"Beta", "Gamma", "Alpha"}, {NameAt(grid, 1), NameAt(grid, 2), NameAt(grid, 3)})
+        Assert.Equal({"Beta", "Gamma", "Alpha"}, Column(grid, 3))
         Assert.Equal(1, grid.grdRules(1, 1))
         grid.Dispose()
     End Sub
@@ -104,7 +93,7 @@ Public Class RuleListTests
         Dim found As New List(Of String)
         For i As Integer = 1 To 4
             grid.RibbonButtonFindNext.PerformClick()
-            found.Add(NameAt(grid, grid.grdRules.Row) & "/" & grid.grdRules.Col)
+            found.Add(CStr(grid.grdRules(grid.grdRules.Row, 3)) & "/" & grid.grdRules.Col)
         Next
         Assert.Equal({"Invoices/3", "Invoices/6", "Old invoices/3", "Old invoices/6"}, found)
         Dim said As New List(Of String)
@@ -177,7 +166,7 @@ Public Class RuleListTests
         File.Delete(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "OutlookStandIn", "execute.log"))
         grid.grdRules.Sort(SortFlags.Descending, 3)
         grid.grdRules.Row = 1
-        Assert.Equal("Gamma", NameAt(grid, 1))
+        Assert.Equal("Gamma", Column(grid, 3)(0))
         Using New Answerer(run)
             grid.RibbonButtonExecuteSelectedRules.PerformClick()
         End Using

@@ -98,6 +98,16 @@ Friend Module TestEnv
                             End Sub)
     End Function
 
+    ''' <summary>The text of grid column col in the data rows, top to bottom.</summary>
+    Friend Function Column(grid As frmGridRules, col As Integer) As String()
+        Return Enumerable.Range(1, grid.grdRules.Rows.Count - 1).Select(Function(r) CStr(grid.grdRules(r, col))).ToArray()
+    End Function
+
+    ''' <summary>The grid row showing the named rule (column 3), or 0 when none does.</summary>
+    Friend Function RowOf(grid As frmGridRules, name As String) As Integer
+        Return Array.IndexOf(Column(grid, 3), name) + 1
+    End Function
+
     ''' <summary>A private field of a form (the values its handlers keep).</summary>
     Friend Function Field(Of T)(owner As Object, name As String) As T
         Return CType(owner.GetType().GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(owner), T)
