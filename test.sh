@@ -11,7 +11,7 @@ out=$(mktemp)
 export HOME=$(mktemp -d)
 set +e
 # A test stuck on a dialog nobody answers ends the run instead of holding it.
-run_x timeout 1200 mono "$runner" tests/PowerRulesManager.Tests/bin/Debug/net48/PowerRulesManager.Tests.dll -parallel none "$@" 2>&1 | tee "$out"
+run_x timeout 1200 mono "$runner" tests/PowerRulesManager.Tests/bin/Debug/net48/PowerRulesManager.Tests.dll -parallel none -noshadow "$@" 2>&1 | tee "$out"
 rc=${PIPESTATUS[0]}
 set -e
 # xunit's summary as the plain closing line: "N passed, N failed".

@@ -41,29 +41,25 @@ Public Class TipsTests
 
     <Fact> Public Sub TipsWindowShowsTheNextTipEachOpenUntilTurnedOff()
         Fresh()
-        ' Where frmTips looks: beside the module (xunit runs a shadow copy of it).
-        Dim tipsFile As String = Path.GetDirectoryName(GetType(frmTips).Assembly.Location) & "\PowerRulesManager-Tips.txt"
-        File.WriteAllLines(tipsFile, {"Tip one", "Tip two", "Tip three"})
-        Try
-            SetSetting("ShowTipsWanted", "True")
-            Dim seen As New List(Of String)
-            For Each turnOff As Boolean In {False, False, False, False, True}
-                Dim grid As frmGridRules = Reopen()
-                Dim tips As frmTips = Application.OpenForms.OfType(Of frmTips)().Single()
-                Assert.True(tips.Visible)
-                seen.Add(tips.lblTip.Text)
-                tips.chkShowTipsWanted.Checked = turnOff
-                tips.cmdOK.PerformClick()
-                grid.Close()
-            Next
-            Assert.Equal({"Tip one", "Tip two", "Tip three", "Tip one", "Tip two"}, seen)
-            Assert.Equal("False", Setting("ShowTipsWanted"))
-            Dim last As frmGridRules = Reopen()
-            Assert.Empty(Application.OpenForms.OfType(Of frmTips)())
-            last.Close()
-        Finally
-            File.Delete(tipsFile)
-        End Try
+        ' The tips shipped beside the module (the tests run it without a shadow copy), one a line.
+        Dim shipped() As String = File.ReadAllLines(Path.Combine(Path.GetDirectoryName(GetType(frmTips).Assembly.Location), "PowerRulesManager-Tips.txt"))
+        SetSetting("ShowTipsWanted", "True")
+        Dim seen As New List(Of String)
+        ' After the last tip the first comes again; the last open turns the tips off.
+        For open As Integer = 0 To shipped.Length
+            Dim grid As frmGridRules = Reopen()
+            Dim tips As frmTips = Application.OpenForms.OfType(Of frmTips)().Single()
+            Assert.True(tips.Visible)
+            seen.Add(tips.lblTip.Text)
+            tips.chkShowTipsWanted.Checked = (open = shipped.Length)
+            tips.cmdOK.PerformClick()
+            grid.Close()
+        Next
+        Assert.Equal(shipped.Concat({shipped(0)}), seen)
+        Assert.Equal("False", Setting("ShowTipsWanted"))
+        Dim last As frmGridRules = Reopen()
+        Assert.Empty(Application.OpenForms.OfType(Of frmTips)())
+        last.Close()
     End Sub
 
 End Class
