@@ -454,6 +454,8 @@ Namespace C1.Win.C1FlexGrid
                 Return m_dataSource
             End Get
             Set(value As Object)
+                ' The table the grid already shows keeps its columns: only the rows follow the table.
+                Dim sameTable As Boolean = value IsNot Nothing AndAlso value Is m_dataSource
                 m_dataSource = value
                 If TypeOf value Is DataView Then
                     m_table = DirectCast(value, DataView).Table
@@ -462,7 +464,7 @@ Namespace C1.Win.C1FlexGrid
                 End If
                 ClearSort()
                 Dim fixedCols As List(Of Column) = m_cols.List.Take(m_cols.Fixed).ToList()
-                If m_table IsNot Nothing Then
+                If m_table IsNot Nothing AndAlso Not sameTable Then
                     m_cols.List.Clear()
                     m_cols.List.AddRange(fixedCols)
                     For Each dc As DataColumn In m_table.Columns
@@ -474,7 +476,7 @@ Namespace C1.Win.C1FlexGrid
                     For Each c As Column In m_cols.List
                         If c.Field IsNot Nothing Then c.TakeField()
                     Next
-                Else
+                ElseIf m_table Is Nothing Then
                     For Each c As Column In m_cols.List
                         c.Field = Nothing
                     Next

@@ -56,13 +56,17 @@ Public Class RuleListTests
         grid.Dispose()
     End Sub
 
-    ' Job 9: Move up/down change the grid; Set execution order and Save All store that order.
+    ' Job 9: Move up/down change the grid and keep its columns; Set execution order and Save All
+    ' store that order.
     <Fact> Public Sub MovedRulesAreSavedInTheGridOrder()
         Dim grid As frmGridRules = OpenGrid("Alpha", "Beta", "Gamma")
+        grid.grdRules.Cols(3).Width = 321
         grid.grdRules.Row = 1
         grid.RibbonButtonMoveDown.PerformClick()
         Assert.Equal({"Beta", "Alpha", "Gamma"}, Column(grid, 3))
         Assert.Equal(2, grid.grdRules.Row)
+        Assert.Equal(321, grid.grdRules.Cols(3).Width)
+        Assert.False(grid.grdRules.Cols(9).Visible)
         grid.grdRules.Row = 3
         grid.RibbonButtonMoveUp.PerformClick()
         Assert.Equal({"Beta", "Gamma", "Alpha"}, Column(grid, 3))
@@ -79,6 +83,7 @@ Public Class RuleListTests
         Assert.Equal({"Beta", "Gamma", "Alpha"}, SavedNames())
         Assert.Equal({"Beta", "Gamma", "Alpha"}, Column(grid, 3))
         Assert.Equal(1, grid.grdRules(1, 1))
+        Assert.Equal("321", Setting("ColumnWidth3"))
         grid.Dispose()
     End Sub
 
