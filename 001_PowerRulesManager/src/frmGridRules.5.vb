@@ -91,6 +91,19 @@ Partial Public Class frmGridRules
 
     End Sub
 
+    Private Sub grdRules_AfterEdit(sender As Object, e As RowColEventArgs) Handles grdRules.AfterEdit
+
+        If m_inAfterEditingEvent Then Return
+
+        m_inAfterEditingEvent = True
+        If e.Col = m_colEnabled Then
+            SetEnableRuleByName(CStr(Me.grdRules(e.Row, m_colName)), CBool(Me.grdRules(e.Row, m_colEnabled)))
+            SaveRules(False)
+        End If
+        m_inAfterEditingEvent = False
+
+    End Sub
+
     Private Sub UpdateSingleRowCommandButtons()
 
         ' The flag stops re-entry while the selection is being read, and AfterSelChange checks the

@@ -87,6 +87,19 @@ Namespace C1.Win.C1FlexGrid
         Inherits EventArgs
     End Class
 
+    ''' <summary>The cell an event is about.</summary>
+    Public Class RowColEventArgs
+        Inherits EventArgs
+
+        Public ReadOnly Property Row As Integer
+        Public ReadOnly Property Col As Integer
+
+        Friend Sub New(row As Integer, col As Integer)
+            Me.Row = row
+            Me.Col = col
+        End Sub
+    End Class
+
     Public Class GetErrorInfoEventArgs
         Inherits EventArgs
 
@@ -370,6 +383,7 @@ Namespace C1.Win.C1FlexGrid
         Public Event AfterSort As EventHandler(Of SortColEventArgs)
         Public Event AfterSelChange As EventHandler(Of RangeEventArgs)
         Public Event GetCellErrorInfo As EventHandler(Of GetErrorInfoEventArgs)
+        Public Event AfterEdit As EventHandler(Of RowColEventArgs)
 
         Public Sub New()
             m_cols = New ColumnCollection(Me)
@@ -389,6 +403,7 @@ Namespace C1.Win.C1FlexGrid
             End With
             AddHandler m_view.CellValueNeeded, AddressOf View_CellValueNeeded
             AddHandler m_view.CellValuePushed, AddressOf View_CellValuePushed
+            AddHandler m_view.CellContentClick, AddressOf View_CellContentClick
             AddHandler m_view.CellPainting, AddressOf View_CellPainting
             AddHandler m_view.CellMouseEnter, AddressOf View_CellMouseEnter
             AddHandler m_view.SelectionChanged, AddressOf View_SelectionChanged
@@ -896,8 +911,15 @@ Namespace C1.Win.C1FlexGrid
             If row < m_rows.List.Count AndAlso col < m_cols.List.Count Then e.Value = Item(row, col)
         End Sub
 
+        ''' <summary>A user's edit reaches the model, then AfterEdit.</summary>
         Private Sub View_CellValuePushed(sender As Object, e As DataGridViewCellValueEventArgs)
             Item(e.RowIndex + m_rows.Fixed, e.ColumnIndex + m_cols.Fixed) = e.Value
+            RaiseEvent AfterEdit(Me, New RowColEventArgs(e.RowIndex + m_rows.Fixed, e.ColumnIndex + m_cols.Fixed))
+        End Sub
+
+        ''' <summary>A click on a check box commits it at once, as in the C1 grid.</summary>
+        Private Sub View_CellContentClick(sender As Object, e As DataGridViewCellEventArgs)
+            If m_view.IsCurrentCellInEditMode AndAlso TypeOf m_view.CurrentCell Is DataGridViewCheckBoxCell Then m_view.EndEdit()
         End Sub
 
         Private Sub View_ColumnWidthChanged(sender As Object, e As DataGridViewColumnEventArgs)

@@ -203,6 +203,34 @@ Public Class SaveAllTests
 
 End Class
 
+''' <summary>Job 19: the grid's Enabled check box.</summary>
+Public Class EnabledTests
+
+    ''' <summary>A left click in the middle of the grid's cell, as a user clicks it.</summary>
+    Private Shared Sub ClickCell(grid As frmGridRules, row As Integer, col As Integer)
+        Dim view As DataGridView = grid.grdRules.Controls.OfType(Of DataGridView)().Single()
+        Dim cell As Rectangle = view.GetCellDisplayRectangle(col - 1, row - 1, False)
+        Dim at As New MouseEventArgs(MouseButtons.Left, 1, cell.X + cell.Width \ 2, cell.Y + cell.Height \ 2, 0)
+        For Each handler As String In {"OnMouseDown", "OnMouseUp", "OnMouseClick"}
+            GetType(DataGridView).GetMethod(handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(view, {at})
+        Next
+    End Sub
+
+    <Fact> Public Sub UncheckingEnabledDisablesTheRuleAtSaveAllAndCheckingEnablesIt()
+        Dim grid As frmGridRules = OpenGrid("Bills", "Travel")
+        For Each enable As Boolean In {False, True}
+            ClickCell(grid, RowOf(grid, "Travel"), 2)
+            Assert.True(grid.RibbonButtonSaveAll.Enabled)
+            grid.RibbonButtonSaveAll.PerformClick()
+            Dim saved As Outlook.Rules = SavedRules()
+            Assert.Equal({True, enable}, {saved.Item("Bills").Enabled, saved.Item("Travel").Enabled})
+            Assert.Equal(enable, grid.grdRules(RowOf(grid, "Travel"), 2))
+        Next
+        grid.Close()
+    End Sub
+
+End Class
+
 ''' <summary>Jobs 12, 13 and 18: Print, Save As and Help.</summary>
 Public Class OutputTests
 
