@@ -101,15 +101,12 @@ Namespace C1.Win.C1FlexGrid
     End Class
 
     Public Class GetErrorInfoEventArgs
-        Inherits EventArgs
+        Inherits RowColEventArgs
 
-        Public ReadOnly Property Row As Integer
-        Public ReadOnly Property Col As Integer
         Public Property ErrorText As String
 
         Friend Sub New(row As Integer, col As Integer)
-            Me.Row = row
-            Me.Col = col
+            MyBase.New(row, col)
         End Sub
     End Class
 
@@ -913,8 +910,10 @@ Namespace C1.Win.C1FlexGrid
 
         ''' <summary>A user's edit reaches the model, then AfterEdit.</summary>
         Private Sub View_CellValuePushed(sender As Object, e As DataGridViewCellValueEventArgs)
-            Item(e.RowIndex + m_rows.Fixed, e.ColumnIndex + m_cols.Fixed) = e.Value
-            RaiseEvent AfterEdit(Me, New RowColEventArgs(e.RowIndex + m_rows.Fixed, e.ColumnIndex + m_cols.Fixed))
+            Dim row As Integer = e.RowIndex + m_rows.Fixed
+            Dim col As Integer = e.ColumnIndex + m_cols.Fixed
+            Item(row, col) = e.Value
+            RaiseEvent AfterEdit(Me, New RowColEventArgs(row, col))
         End Sub
 
         ''' <summary>A click on a check box commits it at once, as in the C1 grid.</summary>
