@@ -5,7 +5,7 @@ Imports PowerRulesManager
 Imports Xunit
 Imports Outlook = Microsoft.Office.Interop.Outlook
 
-''' <summary>What the grid tests share: reopening without a fresh start, header clicks, settings.</summary>
+''' <summary>What the grid tests share: reopening without a fresh start, header and cell clicks, settings.</summary>
 Friend Module GridTestSteps
 
     ''' <summary>Opens the grid again as the user would the next time, keeping rules and settings.</summary>
@@ -20,6 +20,16 @@ Friend Module GridTestSteps
         Dim view As DataGridView = grid.grdRules.Controls.OfType(Of DataGridView)().Single()
         Dim args As New DataGridViewCellMouseEventArgs(col - 1, -1, 5, 5, New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0))
         GetType(DataGridView).GetMethod("OnColumnHeaderMouseClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(view, {args})
+    End Sub
+
+    ''' <summary>A left click in the middle of the grid's cell, as a user clicks it.</summary>
+    Friend Sub ClickCell(grid As frmGridRules, row As Integer, col As Integer)
+        Dim view As DataGridView = grid.grdRules.Controls.OfType(Of DataGridView)().Single()
+        Dim cell As Rectangle = view.GetCellDisplayRectangle(col - 1, row - 1, False)
+        Dim at As New MouseEventArgs(MouseButtons.Left, 1, cell.X + cell.Width \ 2, cell.Y + cell.Height \ 2, 0)
+        For Each handler As String In {"OnMouseDown", "OnMouseUp", "OnMouseClick"}
+            GetType(DataGridView).GetMethod(handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(view, {at})
+        Next
     End Sub
 
     Friend Function Setting(key As String) As String
@@ -205,16 +215,6 @@ End Class
 
 ''' <summary>Job 19: the grid's Enabled check box.</summary>
 Public Class EnabledTests
-
-    ''' <summary>A left click in the middle of the grid's cell, as a user clicks it.</summary>
-    Private Shared Sub ClickCell(grid As frmGridRules, row As Integer, col As Integer)
-        Dim view As DataGridView = grid.grdRules.Controls.OfType(Of DataGridView)().Single()
-        Dim cell As Rectangle = view.GetCellDisplayRectangle(col - 1, row - 1, False)
-        Dim at As New MouseEventArgs(MouseButtons.Left, 1, cell.X + cell.Width \ 2, cell.Y + cell.Height \ 2, 0)
-        For Each handler As String In {"OnMouseDown", "OnMouseUp", "OnMouseClick"}
-            GetType(DataGridView).GetMethod(handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(view, {at})
-        Next
-    End Sub
 
     <Fact> Public Sub UncheckingEnabledDisablesTheRuleAtSaveAllAndCheckingEnablesIt()
         Dim grid As frmGridRules = OpenGrid("Bills", "Travel")
