@@ -297,7 +297,7 @@ Partial Public Class CPowerRule
                             oneOffEntryId = rdoSession.CreateOneOffEntryID(recipientName, recipientType, recipientSmtpAddress)
                             olAddressEntry = olSession.GetAddressEntryFromID(oneOffEntryId)
                             olRecipient.AddressEntry = olAddressEntry
-                            olRecipient.Type = Outlook.OlMailRecipientType.olTo
+                            olRecipient.Type = Outlook.OlMailRecipientType.olOriginator
                         End If
                         ' Verify that we have a valid / resolvable recipient before trying to add him to the rule.
                         resolved = False
