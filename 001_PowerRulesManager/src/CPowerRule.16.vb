@@ -295,7 +295,7 @@ Partial Public Class CPowerRule : Implements Outlook.Rule
                             allExceptionsWanted = False AndAlso
                             m_olRule.RuleType = Outlook.OlRuleType.olRuleReceive Then
                             m_allowableExceptions.Add(Outlook.OlRuleConditionType.olConditionFromRssFeed)
-                            rtfExRuleAsText.SelectedText = "message is from these RSS feeds: " & TypeName(objRuleConditionAs)
+                            rtfExRuleAsText.SelectedText = "message is from these RSS feeds: " & FetchTextFromList(objRuleConditionAs.FromRssFeed, False)
                             bFirstExceptionSpecified = True
                         End If
                         objRuleConditionAs = Nothing
@@ -531,10 +531,9 @@ Partial Public Class CPowerRule : Implements Outlook.Rule
                     ElseIf objRuleCondition.ConditionType = Outlook.OlRuleConditionType.olConditionSubject Then
                         Dim objRuleConditionAs As Outlook.TextRuleCondition = objRuleConditions.Subject
                         Dim ct As Outlook.OlRuleConditionType = objRuleConditionAs.ConditionType
-                        ' This branch tests only Enabled, so in placeholder mode a disabled
-                        ' subject condition is not listed. An enabled one gets the placeholder
-                        ' link.
-                        If objRuleConditionAs.Enabled Then
+                        ' In placeholder mode the subject condition is listed whether or not it
+                        ' is enabled, and gets the placeholder link.
+                        If objRuleConditionAs.Enabled Or allExceptionsWanted Then
                             rtfExRuleAsText.SelectedText = "subject contains "
                             m_allowableExceptions.Add(Outlook.OlRuleConditionType.olConditionSubject)
                             Dim stringArray As String() = objRuleConditionAs.Text
