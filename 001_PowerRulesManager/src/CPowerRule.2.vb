@@ -139,7 +139,7 @@ Partial Public Class CPowerRule
                             objConditions.Importance.Importance = theGivenConditions.Importance.Importance
 
                         ElseIf olCondition.ConditionType = Outlook.OlRuleConditionType.olConditionLocalMachineOnly Then
-                            objConditions.OnLocalMachine.Enabled = False
+                            objConditions.OnLocalMachine.Enabled = True
 
                         ElseIf olCondition.ConditionType = Outlook.OlRuleConditionType.olConditionMeetingInviteOrUpdate Then
                             objConditions.MeetingInviteOrUpdate.Enabled = True
