@@ -214,7 +214,7 @@ ProcError:
                     Dim theFromRSSFeedCondition As Outlook.FromRssFeedRuleCondition = theRuleConditions.FromRssFeed
                     If theFromRSSFeedCondition.Enabled = True Then
                         theConditions = theConditions & theStr & _
-                                       "message is from these RSS feeds: " & TypeName(theFromRSSFeedCondition)
+                                       "message is from these RSS feeds: " & FetchTextFromList(theFromRSSFeedCondition.FromRssFeed, False)
                     End If
                     theFromRSSFeedCondition = Nothing
                 ElseIf theTempCondition.ConditionType = Outlook.OlRuleConditionType.olConditionHasAttachment Then
