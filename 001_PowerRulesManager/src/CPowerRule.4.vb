@@ -253,7 +253,7 @@ Partial Public Class CPowerRule
                         ' matching none of the cases below adds no suffix.
                         strActions = strActions & separator & "mark the message to " & ruleActionTask.FlagTo
 
-                        If ruleActionTask.MarkInterval = CType(9, Outlook.OlMarkInterval) Then
+                        If ruleActionTask.MarkInterval = Outlook.OlMarkInterval.olMarkComplete Then
                             strActions = strActions & " complete"
                         ElseIf ruleActionTask.MarkInterval = Outlook.OlMarkInterval.olMarkToday Then
                             strActions = strActions & " due today"
