@@ -207,7 +207,7 @@ Partial Public Class CPowerRule
             ElseIf olExceptionCondition.ConditionType = Outlook.OlRuleConditionType.olConditionFromRssFeed Then
                 'The Exceptions are based on messages from certain RSS feeds.
                 olFromRSSFeedPhrase = olExceptions.FromRssFeed    'Gets a FromRssFeedRuleCondition reference.
-                If olFromRSSFeedPhrase.Enabled Then strExceptionsText = strExceptionsText & strExceptionQuestion & "message is from these RSS feeds: " & TypeName(olFromRSSFeedPhrase)
+                If olFromRSSFeedPhrase.Enabled Then strExceptionsText = strExceptionsText & strExceptionQuestion & "message is from these RSS feeds: " & FetchTextFromList(olFromRSSFeedPhrase.FromRssFeed)
                 olFromRSSFeedPhrase = Nothing
 
             ElseIf olExceptionCondition.ConditionType = Outlook.OlRuleConditionType.olConditionHasAttachment Then
@@ -679,9 +679,9 @@ ErrorHandler:
         ' Only these three entities are recognised, and CompareMethod.Text makes the match
         ' case-insensitive, so "&AMP;" is decoded as well. Other entities such as "&quot;" stay as
         ' they are.
-        result = Replace(result, "&amp;", "&", , , CompareMethod.Text)
         result = Replace(result, "&lt;", "<", , , CompareMethod.Text)
         result = Replace(result, "&gt;", ">", , , CompareMethod.Text)
+        result = Replace(result, "&amp;", "&", , , CompareMethod.Text)
         XMLDecode = result
     End Function
 
