@@ -268,8 +268,10 @@ Partial Public Class CPowerRule
                         If olFromRssFeedRuleCondition.Enabled Then
                             strLine = "  <ConditionFromRSSFeed Enabled=""True"">"
                             strTemp = strTemp & vbCrLf & strLine
-                            strLine = "    <ConditionFromRSSFeedData>" & XMLEncode(olFromRssFeedRuleCondition.FromRssFeed.ToString) & "</ConditionFromRSSFeedData>"
-                            strTemp = strTemp & vbCrLf & strLine
+                            For Each strFeed As String In CType(olFromRssFeedRuleCondition.FromRssFeed, String())
+                                strLine = "    <ConditionFromRSSFeedData>" & XMLEncode(strFeed) & "</ConditionFromRSSFeedData>"
+                                strTemp = strTemp & vbCrLf & strLine
+                            Next
                             strLine = "  </ConditionFromRSSFeed>"
                             strTemp = strTemp & vbCrLf & strLine
                         End If
@@ -423,7 +425,7 @@ Partial Public Class CPowerRule
                             ' lists the elements are suffixed 0 and 1.
                             For lngX = 0 To olTempObject.Length - 1
                                 olAddresses = olTempObject(lngX)
-                                strLine = "    <ConditionSenderInAddressBookData" & (CType(lngX, String)) & "><!CDATA[" &
+                                strLine = "    <ConditionSenderInAddressBookData" & (CType(lngX, String)) & "><![CDATA[" &
                                     XMLEncode(olAddresses.Name) &
                                     "]]></ConditionSenderInAddressBookData" & (CType(lngX, String)) & ">"
                                 strTemp = strTemp & vbCrLf & strLine
@@ -437,12 +439,13 @@ Partial Public Class CPowerRule
                                 lngErrLine = 262
                                 olAddresses = olSenderInAddressList.AddressList
                                 lngErrLine = 264
-                                strLine = "    <ConditionSenderInAddressBookData" & (CType(lngX, String)) & "><!CDATA[" &
+                                strLine = "    <ConditionSenderInAddressBookData" & (CType(lngX, String)) & "><![CDATA[" &
                                     XMLEncode(olAddresses.Name) &
                                     "]]></ConditionSenderInAddressBookData" & (CType(lngX, String)) & ">"
                                 lngErrLine = 266
                                 strTemp = strTemp & vbCrLf & strLine
                             End If
+                            On Error GoTo ErrorHandler
                             strLine = "  </ConditionSenderInAddressBook>"
                             strTemp = strTemp & vbCrLf & strLine
                         End If
