@@ -77,7 +77,7 @@ Partial Public Class CPowerRule
                         ActionsAsXML = ActionsAsXML & vbCrLf & sAction
                     End If
                     CategoryAction = Nothing
-                ElseIf Action.ActionType = Outlook.OlRuleActionType.olRuleActionCC Then
+                ElseIf Action.ActionType = Outlook.OlRuleActionType.olRuleActionCcMessage Then
                     Dim cc As Outlook.SendRuleAction
 
                     cc = Actions.cc
