@@ -156,9 +156,11 @@ Partial Public Class CPowerRule
                     RulCondCat = RulCons.Category
                     If RulCondCat.Enabled Then
                         xRet = xRet & vbNewLine & "  <ExceptionCategories Enabled=""True"">"
-                        ' The categories value goes through CStr and XMLEncode and is written as
-                        ' one element, not one element per category.
-                        xRet = xRet & vbNewLine & "    <ExceptionCategoriesData>" & XMLEncode(CStr(RulCondCat.Categories)) & "</ExceptionCategoriesData>"
+                        ' Each category goes through XMLEncode and is written as its own element.
+                        arrString = RulCondCat.Categories
+                        For f = 0 To arrString.Length - 1
+                            xRet = xRet & vbNewLine & "    <ExceptionCategoriesData>" & XMLEncode(arrString(f)) & "</ExceptionCategoriesData>"
+                        Next
                         xRet = xRet & vbNewLine & "  </ExceptionCategories>"
                     End If
                     RulCondCat = Nothing
@@ -185,9 +187,12 @@ Partial Public Class CPowerRule
                     RulCondFrm = RulCons.FormName
                     If RulCondFrm.Enabled Then
                         xRet = xRet & vbNewLine & "  <ExceptionFormName Enabled=""True"">"
-                        ' The form name is written as a single data element, encoded with
+                        ' Each form name is written as its own data element, encoded with
                         ' XMLEncode but not wrapped in CDATA.
-                        xRet = xRet & vbNewLine & "    <ExceptionFormNameData>" & XMLEncode(CStr(RulCondFrm.FormName)) & "</ExceptionFormNameData>"
+                        arrString = RulCondFrm.FormName
+                        For f = 0 To arrString.Length - 1
+                            xRet = xRet & vbNewLine & "    <ExceptionFormNameData>" & XMLEncode(arrString(f)) & "</ExceptionFormNameData>"
+                        Next
                         xRet = xRet & vbNewLine & "  </ExceptionFormName>"
                     End If
                     RulCondFrm = Nothing
@@ -224,7 +229,10 @@ Partial Public Class CPowerRule
                     If RulCondRSS.Enabled Then
                         xRet = xRet & vbNewLine & "  <ExceptionFromRSSFeed Enabled=""True"">"
                         'UPGRADE_WARNING: Couldn't resolve default property of object RulCondRSS.FromRssFeed. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
-                        xRet = xRet & vbNewLine & "    <ExceptionFromRSSFeedData>" & XMLEncode(RulCondRSS.FromRssFeed.ToString) & "</ExceptionFromRSSFeedData>"
+                        arrString = RulCondRSS.FromRssFeed
+                        For f = 0 To arrString.Length - 1
+                            xRet = xRet & vbNewLine & "    <ExceptionFromRSSFeedData>" & XMLEncode(arrString(f)) & "</ExceptionFromRSSFeedData>"
+                        Next
                         xRet = xRet & vbNewLine & "  </ExceptionFromRSSFeed>"
                     End If
                     RulCondRSS = Nothing
@@ -341,13 +349,13 @@ Partial Public Class CPowerRule
                         For index = 0 To AdrL.Length - 1
                             Addr = AdrL(index)
                             xRet = xRet & vbNewLine & "    <ExceptionSenderInAddressBookData" & _
-                                            CStr(index) & "><!CDATA[" & _
+                                            CStr(index) & "><![CDATA[" & _
                                             XMLEncode(Addr.Name()) & "]]></ExceptionSenderInAddressBookData" & _
                                             CStr(index) & ">"
                         Next
                         Addr = RulCondAdrList.AddressList
                         xRet = xRet & vbNewLine & "    <ExceptionSenderInAddressBookData" & _
-                            CStr(index) & "><!CDATA[" & _
+                            CStr(index) & "><![CDATA[" & _
                             XMLEncode(Addr.Name()) & "]]></ExceptionSenderInAddressBookData" & _
                             CStr(index) & ">"
                         xRet = xRet & vbNewLine & "  </ExceptionSenderInAddressBook>"
