@@ -86,6 +86,7 @@ Partial Public Class CPowerRule
         Exit Function
 
 ErrHandler:
+        RestoreFromXML = False
         CYSUtil.YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, "PowerRulesManager.CPowerRule.RestoreFromXML")
     End Function
 
