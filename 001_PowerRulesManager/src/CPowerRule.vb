@@ -56,7 +56,6 @@ Imports ElnetoShared.CYSUtil
     ' Every Outlook.Rule member below delegates to this wrapped rule, so olRule must not be
     ' Nothing.
     m_olRule = olRule
-    m_useFolderShortNames = True
     m_contactsList = New Specialized.StringCollection
     m_invalidDescription = ""
     m_invalidACE = 0
@@ -110,7 +109,11 @@ ErrHandler:
     ' Errors from Outlook are shown to the user and not raised, so the caller cannot tell a failed
     ' run from a successful one.
     YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, vbOK, "PowerRulesManager.CPowerRule.Execute")
-    YSUtil_MsgBox("Error occurred while running rule '" & m_olRule.Name & "' on folder '" & Folder.Name & "'", vbOK, "PowerRulesManager.CPowerRule.Execute")
+    If Folder Is Nothing Then
+      YSUtil_MsgBox("Error occurred while running rule '" & m_olRule.Name & "'", vbOK, "PowerRulesManager.CPowerRule.Execute")
+    Else
+      YSUtil_MsgBox("Error occurred while running rule '" & m_olRule.Name & "' on folder '" & Folder.Name & "'", vbOK, "PowerRulesManager.CPowerRule.Execute")
+    End If
   End Sub
 
   Public Property ExecutionOrder() As Integer Implements Outlook._Rule.ExecutionOrder
@@ -388,8 +391,9 @@ ErrHandler:
     Exit Function
 
 ErrHandler:
-    ' The error is only shown. The function returns whatever result was set before it, which is
-    ' False if no check had failed yet.
+    ' The error is shown and the conditions are reported as invalid.
+    InvalidConditions = True
+    m_invalidDescription = Err.Description
     YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, vbOK, "PowerRulesManager.CPowerRule.InvalidConditions")
     Exit Function
   End Function
@@ -440,16 +444,20 @@ ErrHandler:
             ns = m_olRule.Session
             cats = ns.Categories
 
-            found = False
-            For i = 1 To cats.Count
-              cat = cats.Item(i)
-              ' Substring match on the joined text, ignoring case. With an existing category
-              ' "Work" and a rule assigning "Personal Work", InStr returns 10, so the category
-              ' counts as found. One existing name anywhere in the text is enough for the whole
-              ' action to pass.
-              ret = InStr(description, cat.Name, CompareMethod.Text)
-              If (ret > 0) Then
-                found = True
+            found = True
+            For Each catName As String In arr
+              ' Each assigned category must match an existing category name exactly, ignoring
+              ' case. One missing name fails the whole action.
+              ret = 0
+              For i = 1 To cats.Count
+                cat = cats.Item(i)
+                If (catName = cat.Name) Then
+                  ret = 1
+                  Exit For
+                End If
+              Next
+              If (ret = 0) Then
+                found = False
                 Exit For
               End If
             Next
@@ -552,7 +560,9 @@ ErrHandler:
     Exit Function
 
 ErrHandler:
-    ' As in InvalidConditions, the error is shown and the result set so far is returned.
+    ' As in InvalidConditions, the error is shown and the actions are reported as invalid.
+    InvalidActions = True
+    m_invalidDescription = Err.Description
     YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, vbOK, "PowerRulesManager.CPowerRule.InvalidActions")
     Exit Function
   End Function
