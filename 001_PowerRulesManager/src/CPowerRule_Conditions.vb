@@ -317,7 +317,8 @@ Partial Public Class CPowerRule
           ' list.
           If (cRssFeed.Enabled = True) And (allConditionsWanted = False) AndAlso (m_olRule.RuleType = Outlook.OlRuleType.olRuleReceive) Then
             m_allowableConditions.Add(Outlook.OlRuleConditionType.olConditionFromRssFeed)
-            rtfExRuleAsText.SelectedText = "the message is from these RSS feeds: " & TypeName(cRssFeed)
+            sTextData = cRssFeed.FromRssFeed
+            rtfExRuleAsText.SelectedText = "the message is from these RSS feeds: " & FetchTextFromList(sTextData, False)
             bRC = True
           End If
           cRssFeed = Nothing
@@ -478,9 +479,9 @@ Partial Public Class CPowerRule
                                          "Condition::AddressList::" & _
                                          oField.ToString & "::New")
             Else
-              ' AddressList comes back as Object and is cast to an AddressList array. The joined
-              ' names serve as both the link text and the tag value.
-              sAddressListName = FetchAddressListNamesFromList(CType(oAddressList, Outlook.AddressList()))
+              ' AddressList comes back as a single AddressList. Its name serves as both the link
+              ' text and the tag value.
+              sAddressListName = CType(oAddressList, Outlook.AddressList).Name
               rtfExRuleAsText.InsertLink(sAddressListName, _
                                          "Condition::AddressList::" & oField.ToString & _
                                          "::" & sAddressListName)
