@@ -164,6 +164,7 @@ L3:
         Dim rules2delete As Collection
         Dim bRc As Boolean
         Dim bFirstDeleted As Boolean
+        Dim bBackupOk As Boolean = True
         Dim deleteRuleFilename As String
         Dim i As Integer
         Dim WhereAt As Integer
@@ -203,19 +204,21 @@ L3:
                 ' The header is written only on the first invalid rule, so no file is made when
                 ' every rule is valid.
                 If Not bFirstDeleted Then
-                    WriteToXMLFile(deleteRuleFilename, "<?xml version=""1.0"" encoding=""utf-8""?>")
-                    WriteToXMLFile(deleteRuleFilename, "<DeletedRules>", True)
+                    bBackupOk = bBackupOk And WriteToXMLFile(deleteRuleFilename, "<?xml version=""1.0"" encoding=""utf-8""?>")
+                    bBackupOk = bBackupOk And WriteToXMLFile(deleteRuleFilename, "<DeletedRules>", True)
                     bFirstDeleted = True
                 End If
                 WriteToLog("DeleteInvalidRules", "Deleting rule " & i & ": " & powerRule.Name & "; Reason: " & powerRule.InvalidDescription)
-                WriteToXMLFile(deleteRuleFilename, powerRule.XMLText, True)
+                bBackupOk = bBackupOk And WriteToXMLFile(deleteRuleFilename, powerRule.XMLText, True)
                 ' Removal waits until the scan ends, so indices stay valid while reading rules.
                 rules2delete.Add(i)
             End If
             powerRule = Nothing
             ruleCur = Nothing
         Next
-        If bFirstDeleted Then WriteToXMLFile(deleteRuleFilename, "</DeletedRules>", True)
+        If bFirstDeleted Then bBackupOk = bBackupOk And WriteToXMLFile(deleteRuleFilename, "</DeletedRules>", True)
+        ' Rules are removed only when their backup was written in full.
+        If Not bBackupOk Then rules2delete.Clear()
         WhereAt = 12
         bFirstDeleted = False
         ' Removes from the highest index down. Removing a lower index first would shift the later
