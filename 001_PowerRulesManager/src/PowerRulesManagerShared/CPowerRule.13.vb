@@ -73,14 +73,15 @@ Namespace PowerRulesManagerShared
 				BLST = 12
 				GlobalShared.WriteToLog("FetchFolder", "Store not found")
 				Dim bCreate As Boolean
-				' The setting is read with a default of False. When it is off, startFolder stays 0
-				' and the walk below starts from the namespace's top-level folders.
+				' The setting is read with a default of False. When it is off, the function exits
+				' without walking the path.
 				bCreate = CBool(GetSetting(CYSUtil.YSUtil_GetAppTitle(), "PowerRulesManager", "CreateRootFoldersWanted", CStr(False)))
 				If bCreate Then
 					findTheFolder = True
 					GlobalShared.WriteToLog("FetchFolder", "findTheFolder: " & CStr(findTheFolder))
 				Else
 					GlobalShared.WriteToLog("FetchFolder", "Note: User elected to not create unresolved folder paths...exiting")
+					Exit Function
 				End If
 			End If
 
@@ -150,7 +151,10 @@ Namespace PowerRulesManagerShared
 					' If the add gives nothing back, the part is looked up, then added, directly
 					' under the user's Inbox.
 					If folderObj Is Nothing Then
+						On Error Resume Next
 						folderObj = m_olInboxFolder.Folders.Item(partName)
+						Err.Clear()
+						On Error GoTo PROC_ERR
 						If folderObj Is Nothing Then
 							folderObj = m_olInboxFolder.Folders.Add(partName, System.Reflection.Missing.Value)
 							If folderObj Is Nothing Then
