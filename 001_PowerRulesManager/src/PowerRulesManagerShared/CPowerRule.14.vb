@@ -380,7 +380,7 @@ Partial Public Class CPowerRule
                             'Taking care of the condition 
                             If m_olRule.RuleType = OlRuleType.olRuleReceive Then
                                 m_allowableConditions.Add(OlRuleConditionType.olConditionFromRssFeed)
-                                rtfExRuleAsText.SelectedText = "the message is from these RSS feeds: " & TypeName(olRSSRuleCond)
+                                rtfExRuleAsText.SelectedText = "the message is from these RSS feeds: " & FetchTextFromList(olRSSRuleCond.FromRssFeed, False)
                                 bCondAdded = True
                             End If
                         End If
