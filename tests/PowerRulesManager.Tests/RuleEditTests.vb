@@ -280,13 +280,14 @@ Public Class RuleEditTests
 
     <Fact> Public Sub RuleDescriptionLinksEachValueToItsElement()
         Fresh()
-        Dim pr As New CPowerRule(FullRule())
+        Dim r As Outlook.Rule = FullRule()
+        Dim pr As New CPowerRule(r)
         Using box As New RichTextBoxEx.RichTextBoxEx
             Assert.True(pr.RTFText(box))
             Dim targets As List(Of String) = Field(Of List(Of RichTextBoxEx.CustomLinkInfo))(box, "m_links").Select(Function(l) l.Hyperlink).ToList()
             Assert.Equal({"Condition::Text::olConditionSubject::'Full'",
                           "Condition::Importance::olConditionImportance::olImportanceHigh",
-                          "Action::Folder::olRuleActionMoveToFolder::Receipts",
+                          "Action::Folder::olRuleActionMoveToFolder::" & r.Actions.MoveToFolder.Folder.FolderPath,
                           "Exception::Text::olConditionBody::'urgent'"}, targets)
             Assert.Equal("When a message is received, |if the subject contains 'Full' and |the message has High level of importance|" &
                          "then move the message to Receipts|and delete the message|except if body contains 'urgent'|and message has an attachment",

@@ -44,6 +44,7 @@ Namespace PowerRulesManagerShared
             Dim lngCount As Integer
             Dim lngThisCount As Integer
             Dim lngTemp As Integer
+            Dim lngSeparatorStart As Integer
             Dim olRecipients As Recipients
             Dim olRecipient As Recipient
             Dim strData As String
@@ -107,7 +108,9 @@ Namespace PowerRulesManagerShared
                     If olRuleAction.Enabled Or allActionsWanted Then
                         ' The separator goes before an item, not after it. The first written item
                         ' gets none, and the last line break is added once after the loop.
+                        lngSeparatorStart = -1
                         If blnStillWorkingOnSomething Then
+                            lngSeparatorStart = rtfExRuleAsText.TextLength
                             'Add some \r\n in preparation for the next statement.
                             If allActionsWanted = False Then
                                 'No need to say and on first statement
@@ -623,7 +626,7 @@ Namespace PowerRulesManagerShared
                                             rtfExRuleAsText.AddCustomLink(oNewLink)
                                         Else
                                             strPathName = olFromFolder.FolderPath
-                                            strPathName = olFromFolder.Name
+                                            strPathName = Replace(strPathName, "\", "\\")
 
                                             ' Logs the hyperlink value before the link is added.
                                             GlobalShared.WriteToLog(PROCNAME,
@@ -908,6 +911,13 @@ Namespace PowerRulesManagerShared
                                     blnStillWorkingOnSomething = True
                                 End If
                         End Select
+
+                        'Remove a separator that no statement followed.
+                        If Not blnStillWorkingOnSomething AndAlso lngSeparatorStart >= 0 Then
+                            rtfExRuleAsText.rtb.Select(lngSeparatorStart, rtfExRuleAsText.TextLength - lngSeparatorStart)
+                            rtfExRuleAsText.SelectedText = ""
+                            blnStillWorkingOnSomething = True
+                        End If
                     End If
 
                 Next lngTemp
