@@ -273,6 +273,8 @@ L0:
         Dim theOriginalRecipient As Outlook.Recipient
         Dim strName As String
         Dim bResolved As Boolean
+        Dim iErrNumber As Integer
+        Dim strErrDescription As String
 
         ' Recipients is 1-based like the other Outlook collections.
         iTotal = theGivenRecipientList.Count
@@ -361,8 +363,11 @@ L0:
         Exit Sub
 L0:
         ' Any error ends the whole loop. Recipients added before it stay on the list, and later
-        ' ones are not processed.
-        Call CYSUtil.YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, "PowerRulesManager.CPowerRule.AppendRecipientsToList")
+        ' ones are not processed. The error is then passed up to the caller.
+        iErrNumber = Err.Number
+        strErrDescription = Err.Description
+        Call CYSUtil.YSUtil_MsgBox("Error occurred.  Reason: " & strErrDescription, MsgBoxResult.Ok, "PowerRulesManager.CPowerRule.AppendRecipientsToList")
+        Err.Raise(iErrNumber, , strErrDescription)
     End Sub
 
 #End Region
