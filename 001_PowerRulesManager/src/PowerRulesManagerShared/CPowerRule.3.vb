@@ -240,7 +240,9 @@ ErrHandler:
                ElseIf (olCurrentCondition.ConditionType = Outlook.OlRuleConditionType.olConditionFromRssFeed) Then
                   Dim olTypeRule As Outlook.FromRssFeedRuleCondition = olTheRules.FromRssFeed
                   If olTypeRule.Enabled Then
-                     sToMerge = sToMerge & sAnd & "message is from these RSS feeds: " & TypeName(olTypeRule)
+                     theParams = olTypeRule.FromRssFeed
+                     sText = FetchTextFromList(theParams, False)
+                     sToMerge = sToMerge & sAnd & "message is from these RSS feeds: " & sText
                   End If
                   olTypeRule = Nothing
                ElseIf (olCurrentCondition.ConditionType = Outlook.OlRuleConditionType.olConditionHasAttachment) Then
