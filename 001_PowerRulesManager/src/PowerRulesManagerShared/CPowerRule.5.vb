@@ -164,8 +164,10 @@ Partial Public Class CPowerRule
                     Dim ruleCondFrmRSSFd As Outlook.FromRssFeedRuleCondition    'handle 'message is from these RSS feeds'
                     ruleCondFrmRSSFd = exceptRuleCond.FromRssFeed
                     If ruleCondFrmRSSFd.Enabled Then
+                        textList = ruleCondFrmRSSFd.FromRssFeed
+                        keywordList = FetchTextFromList(textList)                'identify text fields
                         strText = strText & xSeparator & "message is from these RSS feeds:" & " " & _
-                                         TypeName(ruleCondFrmRSSFd)
+                                         keywordList
                     End If
                     ruleCondFrmRSSFd = Nothing
 
@@ -559,9 +561,9 @@ ErrHandler:
     ''' </summary>
     Private Function XMLDecode(ByVal expression As String) As String
         Dim bRetVal As String = expression
-        bRetVal = Replace(bRetVal, "&amp;", "&", , , CompareMethod.Text)
         bRetVal = Replace(bRetVal, "&lt;", "<", , , CompareMethod.Text)
         bRetVal = Replace(bRetVal, "&gt;", ">", , , CompareMethod.Text)
+        bRetVal = Replace(bRetVal, "&amp;", "&", , , CompareMethod.Text)
         Return bRetVal
     End Function
 
