@@ -116,6 +116,7 @@ Partial Public Class CPowerRule
         Exit Function
 
 L0:
+        RestoreFromXML = False
         YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, "PowerRulesManager.CPowerRule.RestoreFromXML")
 
     End Function
