@@ -212,10 +212,18 @@ Public Class ValidationTests
         gone.Conditions.From.Enabled = True
         AddRule(rules, "Travel", "Trip", Folder(ns, "Receipts"))
         rules.Save()
+        Dim backup As String = CYSUtil.YSUtil_GetAppDataFolder() & "Deleted Rules - " & Today.ToString("yyyy-MM-dd") & ".xml"
+
+        ' A backup that cannot be written keeps the rule.
+        Directory.CreateDirectory(backup)
+        Using Answerer.Clicking("OK")
+            Call New CRulesCleaner().DeleteInvalidRules(New OutlookStandIn.Application().GetNamespace("MAPI"))
+        End Using
+        Assert.Equal({"Bills", "Old friend", "Travel"}, SavedNames())
+        Directory.Delete(backup)
 
         Call New CRulesCleaner().DeleteInvalidRules(New OutlookStandIn.Application().GetNamespace("MAPI"))
         Assert.Equal({"Bills", "Travel"}, SavedNames())
-        Dim backup As String = CYSUtil.YSUtil_GetAppDataFolder() & "Deleted Rules - " & Today.ToString("yyyy-MM-dd") & ".xml"
         Dim deleted As XElement = XDocument.Load(backup).Root
         Assert.Equal("DeletedRules", deleted.Name.LocalName)
         Assert.Equal({"Old friend"}, deleted.<Rule>.Select(Function(r) r.<Name>.Value))

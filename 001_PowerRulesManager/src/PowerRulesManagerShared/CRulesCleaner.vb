@@ -56,6 +56,7 @@ PROC_ERR:
         Dim Sess As Redemption.RDOSession
         Dim DoSettings As Redemption.RDOSelectFoldersDialog
         Dim RetVal As Boolean
+        Resume Retry
 
 Retry:
         Err.Clear()
@@ -211,11 +212,11 @@ PROC_FAIL:
                 End If
 
                 GlobalShared.WriteToLog("DeleteInvalidRules", "Deleting rule " & i & ": " & powerRule.Name & "; Reason: " & powerRule.InvalidDescription)
-                WriteToXMLFile(sXMLFilePathName, powerRule.XMLText, True)
-
-                ' Only the index is recorded. Removing inside this loop would shift later indices
-                ' while the loop is still reading them.
-                lDeleteMe.Add(i)
+                If WriteToXMLFile(sXMLFilePathName, powerRule.XMLText, True) Then
+                    ' Only the index is recorded. Removing inside this loop would shift later indices
+                    ' while the loop is still reading them.
+                    lDeleteMe.Add(i)
+                End If
             End If
 
             powerRule = Nothing
