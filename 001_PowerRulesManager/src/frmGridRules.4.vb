@@ -167,8 +167,9 @@ Partial Public Class frmGridRules
         If rulesHaveProblem Then
             'try to see if this fixes the rule
             On Error Resume Next
-            For myRuleCt = 1 To m_olRules.Count
+            For myRuleCt = m_olRules.Count To 1 Step -1
                 iError = 40
+                myRule = Nothing
                 myRule = m_olRules.Item(myRuleCt)
                 Err.Clear()
                 If myRule Is Nothing Then
@@ -265,8 +266,9 @@ Partial Public Class frmGridRules
         Return rulesHaveProblem
 
 ErrorHandler:
-        ' The handler leaves Redraw as it is and returns True, the same result as a partial load.
+        ' The handler restores Redraw and returns True, the same result as a partial load.
         CYSUtil.YSUtil_MsgBox("Error occurred at line " & iError & ".  Reason: " & Err.Description, vbOKOnly, "PowerRulesManager.FillGrid")
+        Me.grdRules.Redraw = True
         If Not myFrmLoadingRules Is Nothing Then myFrmLoadingRules.Close()
         myFrmLoadingRules = Nothing
         m_fillingGrid = False
@@ -340,8 +342,8 @@ ErrorHandler:
                 If Not myRules Is Nothing Then
                     m_olRules = Nothing
                     m_olRules = myRules
-                    ' The requested name is saved, so it is restored at the next start.
-                    SaveSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "StoreName", myWantedStoreName)
+                    ' The name of the store the rules came from is saved, so it is restored at the next start.
+                    SaveSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "StoreName", myStores.DisplayName)
                     If refreshGridWanted = True Then
                         InitializeGrid()
                         alreadyLoadedRules = FillGrid()
