@@ -517,7 +517,10 @@ ErrorHandler:
         Dim breakpt As Integer = 2
         If Me.RibbonButtonSaveAll.Enabled Then
             Dim result As MsgBoxResult = MsgBox("There are unsaved rules. Do you want to save them before Refresh?", MsgBoxStyle.YesNoCancel, "Power Rules Manager")
-            ' Only Yes saves first; No and Cancel both carry on with the reload.
+            ' Yes saves first, No carries on with the reload, and Cancel stops the refresh.
+            If result = MsgBoxResult.Cancel Then
+                Exit Sub
+            End If
             If result = MsgBoxResult.Yes Then
                 RibbonButtonSaveAll_Click(Me, New EventArgs)
             End If

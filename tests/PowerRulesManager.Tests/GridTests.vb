@@ -168,6 +168,12 @@ Public Class SaveAllTests
     <Fact> Public Sub SaveAllSavesTheRulesAndRefreshReloadsThem()
         Dim grid As frmGridRules = OpenGrid("First", "Second")
         MoveFirstRuleDown(grid)
+        ' Refresh answered Cancel keeps the unsaved rules.
+        Using Answerer.Clicking("Cancel")
+            grid.RibbonButtonRefresh.PerformClick()
+        End Using
+        Assert.True(grid.RibbonButtonSaveAll.Enabled)
+        Assert.Equal({"Second", "First"}, Column(grid, 3))
         Assert.Equal({"First", "Second"}, SavedNames())
         grid.RibbonButtonSaveAll.PerformClick()
         Assert.Equal({"Second", "First"}, SavedNames())
