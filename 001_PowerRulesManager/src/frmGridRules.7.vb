@@ -457,6 +457,9 @@ CatchException:
         End If
 
         xmlContent = BackupRulesToXML()
+        If xmlContent Is Nothing Then
+            Exit Sub
+        End If
         ' An empty name from SaveAsXML skips both the XML file and the rule-export file.
         xmlFileName = SaveAsXML(YSUtil_GetUserDefaultFolder(False) & "Rules.xml")
         If xmlFileName <> "" Then
