@@ -79,6 +79,7 @@ EH:
 
         fwtermFrm = New frmRestoreTypeWanted
         restoreChoice = fwtermFrm.ShowDialog()
+        fwtermFrm.Dispose()
         If restoreChoice = MsgBoxResult.Cancel Then Exit Sub
         ' The dialog result is compared with MsgBoxResult. This works because Cancel (2) and Yes
         ' (6) have the same values in DialogResult and MsgBoxResult. Any result other than Yes or
@@ -437,9 +438,9 @@ EH:
                         Else
                             sFailedRuleNames = sFailedRuleNames & Chr(13) & Chr(10) & Normalize(nodeItem.OuterXml)
                         End If
-                        ' Removes the rule at the last index, taken to be the one just created for
-                        ' this node, so a failed rule does not stay half built in the store.
-                        m_olRules.Remove(m_olRules.Count)
+                        ' Removes the rule just created for this node, found by its execution
+                        ' order, so a failed rule does not stay half built in the store.
+                        m_olRules.Remove(olRule.ExecutionOrder)
                         sFailedRulesCount = sFailedRulesCount + 1
                     Else
                         successCount = successCount + 1
@@ -729,9 +730,9 @@ EH:
     End Sub
     Private Sub ShowHelpFile(ByRef pathName As String)
         On Error GoTo EH1
-        ' A window handle and show command of 0 are passed, and the file opens in its default
-        ' application.
-        ShellExecute(Me.Handle.ToInt32, "OPEN", pathName, "", "", 0)
+        ' The form's window handle and a normal show command are passed, and the file opens in its
+        ' default application.
+        If ShellExecute(Me.Handle.ToInt32, "OPEN", pathName, "", "", 1) <= 32 Then GoTo EH
         Exit Sub
 EH:
         MsgBox("An error occurred trying to display the help file.  Please read the help file on the ElnetoSoftware.com web site.", , "Power Rules Manager")
