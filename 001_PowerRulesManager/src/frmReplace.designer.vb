@@ -238,7 +238,7 @@ Partial Class frmReplace
         '
         'frmReplace
         '
-        Me.AcceptButton = Me.cmdCancel
+        Me.AcceptButton = Me.cmdOk
         Me.C1SizerLight1.SetAutoResize(Me, False)
         Me.AutoScaleDimensions = New System.Drawing.SizeF(96.0!, 96.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Dpi
