@@ -73,6 +73,10 @@ Public Class frmReplace
     End Sub
 
     Private Sub cmdReplace_Click(sender As Object, e As EventArgs) Handles cmdReplace.Click
+        If m_newFolder Is Nothing Then
+            MsgBox("Choose a folder to replace with first.", , "Power Rules Manager")
+            Exit Sub
+        End If
         If optLookInAllRules.Checked Then
             ReplaceInAllRules()
         Else
@@ -173,7 +177,7 @@ Public Class frmReplace
 Error_Handler:
         Call YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, ,
             "PowerRulesManager.frmReplace")
-
+        cmdCancel.Enabled = True
     End Sub
     Private Sub ReplaceInSelectedRules()
         Dim i As Integer
