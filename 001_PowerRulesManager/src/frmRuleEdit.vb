@@ -136,7 +136,7 @@ Public Class frmRuleEdit
             ' last. With 7 existing rules, Count is now 8 and the order is 8.
             m_olRule.ExecutionOrder = m_olRules.Count
 
-            nudExecutionOrder.Maximum = m_olRules.Count + 1
+            nudExecutionOrder.Maximum = m_olRules.Count
             nudExecutionOrder.Value = m_olRule.ExecutionOrder
             txtName.Text = RuleNameWanted
 
@@ -165,8 +165,8 @@ Public Class frmRuleEdit
                 End If
                 ' Maximum is set before Value on purpose. NumericUpDown throws if Value is outside
                 ' Minimum..Maximum, and the designer default is 999. With 8 rules the range is 1
-                ' to 9.
-                Me.nudExecutionOrder.Maximum = m_olRules.Count + 1
+                ' to 8.
+                Me.nudExecutionOrder.Maximum = m_olRules.Count
                 Me.nudExecutionOrder.Value = m_powerRule.ExecutionOrder
                 Me.txtName.Text = m_powerRule.Name
 
@@ -476,7 +476,7 @@ ErrHandler:
         End If
 
         lineNumber = 12
-        ' The value comes from nudExecutionOrder, whose range is 1 to the rule count plus 1, set
+        ' The value comes from nudExecutionOrder, whose range is 1 to the rule count, set
         ' at load.
         m_olRule.ExecutionOrder = Convert.ToInt32(nudExecutionOrder.Value)
 
@@ -797,6 +797,7 @@ ErrHandler:
         End If
 
         'clean up
+        passedAddressList.Dispose()
         als = Nothing
         ns = Nothing
 
@@ -840,7 +841,9 @@ ErrHandler:
             If entityType = "olRuleActionNewItemAlert" Then
                 ' Handled inline with InputBox and returned before the frmInputText dialog. The
                 ' current alert text is offered as the default.
-                m_olRule.Actions.NewItemAlert.Text = InputBox("Text To Display", "Power Rules Manager", m_olRule.Actions.NewItemAlert.Text)
+                Dim alertText As String = InputBox("Text To Display", "Power Rules Manager", m_olRule.Actions.NewItemAlert.Text)
+                If alertText = "" Then Return False
+                m_olRule.Actions.NewItemAlert.Text = alertText
                 resultText = True
                 Return resultText
             End If
@@ -911,6 +914,7 @@ ErrHandler:
             resultText = False
         End If
 
+        passedRuleText.Dispose()
         Return resultText
 
 ErrHandler:
@@ -1043,6 +1047,7 @@ ErrHandler:
         End If
 
         'clean up
+        passedAcct.Dispose()
         GetAccount = resultAcct
         ruleAcct = Nothing
         accts = Nothing
@@ -1110,6 +1115,7 @@ ErrHandler:
         End If
 
         'clean up
+        passedCat.Dispose()
         GetCategory = resultCat
         cats = Nothing
         ns = Nothing
@@ -1160,6 +1166,7 @@ ErrHandler:
             resultImportance = False
         End If
 
+        passedImportance.Dispose()
         Return resultImportance
 
 ErrHandler:
@@ -1245,6 +1252,7 @@ ErrHandler:
         End If
 
         'clean up
+        passedInput.Dispose()
         passedInput = Nothing
         System.GC.Collect()
 
