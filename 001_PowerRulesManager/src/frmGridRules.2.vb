@@ -181,7 +181,7 @@ Partial Public Class frmGridRules
             ' The backup sorts the grid by Order; the sort the user chose is put back after it.
             CaptureGridSort()
             backups = BackupRulesToXML(includeVST)
-            WriteToXMLFile(backupFileName, backups, False)
+            If backups IsNot Nothing Then WriteToXMLFile(backupFileName, backups, False)
             ApplyGridSort()
         End If
 
