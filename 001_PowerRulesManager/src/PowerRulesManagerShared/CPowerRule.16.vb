@@ -387,7 +387,7 @@ Namespace PowerRulesManagerShared
                         If olFromRSSFeedRuleCondition.Enabled And allExceptionsWanted = False Then
                            If m_olRule.RuleType = Microsoft.Office.Interop.Outlook.OlRuleType.olRuleReceive Then
                               Me.m_allowableExceptions.Add(OlRuleConditionType.olConditionFromRssFeed)
-                              rtfExRuleAsText.SelectedText = "message is from these RSS feeds: " & TypeName(olFromRSSFeedRuleCondition)
+                              rtfExRuleAsText.SelectedText = "message is from these RSS feeds: " & FetchTextFromList(olFromRSSFeedRuleCondition.FromRssFeed, False)
                               bAppend = True
                            End If
                         End If
