@@ -252,7 +252,7 @@ Partial Public Class CPowerRule
                             strOneOffEntryID = rdoSession2.CreateOneOffEntryID(strName, strType, strAddress)
                             objOutlookAddressEntry = objNameSpace.GetAddressEntryFromID(strOneOffEntryID)
                             objOutlookRecipient.AddressEntry = objOutlookAddressEntry
-                            objOutlookRecipient.Type = Outlook.OlMailRecipientType.olTo
+                            objOutlookRecipient.Type = Outlook.OlMailRecipientType.olOriginator
                         End If
 
 
