@@ -535,6 +535,7 @@ Namespace PowerRulesManagerShared
                                 sXML3 = sXML3 & vbNewLine & sXML2
 
                             End If
+                            On Error GoTo ERROR_HANDLER
 
 
                             sXML2 = "  </ConditionSenderInAddressBook>"
