@@ -173,6 +173,10 @@ Public Class ValidationTests
         noConditions.Conditions.Subject.Enabled = False
         Dim noActions As Outlook.Rule = AddRule(rules, "Watch", "Invoice", receipts)
         noActions.Actions.MoveToFolder.Enabled = False
+        ' "Red" is no category, though "Red Category" is.
+        Dim redTag As Outlook.Rule = AddRule(rules, "Tagged", "Invoice", receipts)
+        redTag.Actions.AssignToCategory.Categories = {"Red Category", "Red"}
+        redTag.Actions.AssignToCategory.Enabled = True
 
         ' The check of a rule that cannot be turned on reports it in a message box.
         Using Answerer.Clicking("OK")
@@ -180,6 +184,7 @@ Public Class ValidationTests
             Assert.Equal("True 3 Rule does not have all options set. Edit this rule to set the options.", Check(noText))
             Assert.Equal("True 1 Warning: This rule has no conditions, so it will apply to ALL emails. Is this what you intended?", Check(noConditions))
             Assert.Equal("False 0", Check(noActions).Substring(0, 7))
+            Assert.StartsWith("True 2 There is no", Check(redTag))
             Assert.Equal("False 0", Check(AddRule(rules, "Bills", "Invoice", receipts)).Substring(0, 7))
         End Using
     End Sub

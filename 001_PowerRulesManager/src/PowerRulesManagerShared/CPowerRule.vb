@@ -42,7 +42,6 @@ Namespace PowerRulesManagerShared
             End If
 
             m_olRule = olRule
-            m_useFolderShortNames = True
             ' Starts empty so ContactNames returns "" instead of failing when no names have been
             ' added.
             m_contactsList = New System.Collections.Specialized.StringCollection
@@ -102,7 +101,11 @@ Namespace PowerRulesManagerShared
 
 ErrorHandler:
             CYSUtil.YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, vbOK, "PowerRulesManager.CPowerRule.Execute")
-            CYSUtil.YSUtil_MsgBox("Error occurred while running rule '" & m_olRule.Name & "' on folder '" & Folder.Name & "'", vbOK, "PowerRulesManager.CPowerRule.Execute")
+            If Folder Is Nothing Then
+                CYSUtil.YSUtil_MsgBox("Error occurred while running rule '" & m_olRule.Name & "'", vbOK, "PowerRulesManager.CPowerRule.Execute")
+            Else
+                CYSUtil.YSUtil_MsgBox("Error occurred while running rule '" & m_olRule.Name & "' on folder '" & Folder.Name & "'", vbOK, "PowerRulesManager.CPowerRule.Execute")
+            End If
         End Sub
 
         Property ExecutionOrder() As Integer Implements Microsoft.Office.Interop.Outlook._Rule.ExecutionOrder
@@ -389,12 +392,11 @@ ErrorHandler:
 
             Exit Function
 
-' The handler shows the error and returns only what earlier items already set. A COM error on the
-' first enabled condition therefore counts as valid for conditions, and Invalid goes on to the
-' actions.
+' The handler shows the error and reports the conditions as invalid.
 ErrorHandler:
+            m_invalidDescription = Err.Description
             CYSUtil.YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, vbOK, "PowerRulesManager.CPowerRule.InvalidConditions")
-            Return InvalidConditions
+            Return True
         End Function
 
         ''' <summary>
@@ -454,24 +456,23 @@ ErrorHandler:
                                 oCurrentCategory = FetchTextFromList(oCategoriesToAssign, False)
 
                                 oCategories = m_olRule.Session.Categories
-                                bCategoryFound = False
+                                bCategoryFound = True
                                 iCount = oCategories.Count
 
-                                ' With no categories defined in the session this loop does not
-                                ' run, so every enabled assign-to-category action is flagged.
-                                For iCat = 1 To iCount
-                                    oCategory = oCategories.Item(iCat)
-                                    ' Case-insensitive substring test: the action passes as soon
-                                    ' as any session category name occurs anywhere in the assigned
-                                    ' text. For example, an assigned "Red Team" passes when the
-                                    ' session only has "Red", and a rule with several categories
-                                    ' passes if just one of them exists.
-                                    k = InStr(oCurrentCategory, oCategory.Name, CompareMethod.Text)
-                                    If k > 0 Then
-                                        bCategoryFound = True
-                                        Exit For
-                                    End If
-                                Next iCat
+                                ' Each assigned category must be a session category name,
+                                ' ignoring case. With no categories defined in the session every
+                                ' enabled assign-to-category action is flagged.
+                                For Each sCategory In oCategoriesToAssign
+                                    k = 0
+                                    For iCat = 1 To iCount
+                                        oCategory = oCategories.Item(iCat)
+                                        If sCategory = oCategory.Name Then
+                                            k = iCat
+                                            Exit For
+                                        End If
+                                    Next iCat
+                                    If k = 0 Then bCategoryFound = False
+                                Next
 
                                 If bCategoryFound = False Then
                                     InvalidActions = True
@@ -579,11 +580,11 @@ ErrorHandler:
             End With
             Exit Function
 
-' As in the conditions check, after an error the result reflects only the actions examined before
-' it; the error itself does not mark the rule invalid.
+' As in the conditions check, an error reports the actions as invalid.
 ErrorHandler:
+            m_invalidDescription = Err.Description
             CYSUtil.YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, vbOK, "PowerRulesManager.CPowerRule.InvalidActions")
-            Return InvalidActions
+            Return True
         End Function
 
     End Class
