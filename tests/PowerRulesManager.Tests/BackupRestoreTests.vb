@@ -2,7 +2,7 @@ Imports System.IO
 Imports PowerRulesManager
 Imports Xunit
 
-''' <summary>Jobs 14 and 15: backup to XML (+ RWZ), restore from XML or RWZ; FailedRules.xml.</summary>
+''' <summary>Backup to XML (+ RWZ), restore from XML or RWZ; FailedRules.xml.</summary>
 Public Class BackupRestoreTests
 
     ''' <summary>
@@ -34,7 +34,7 @@ Public Class BackupRestoreTests
         Return d
     End Function
 
-    ' Job 14 + 15: a backup writes the XML and the RWZ where the user chose; restoring the XML
+    ' A backup writes the XML and the RWZ where the user chose; restoring the XML
     ' with Replace puts the rules back (once each), with Add adds them after the existing ones.
     <Fact> Public Sub BackupThenRestoreReplacingOrAdding()
         Dim grid As frmGridRules = OpenGrid("Alpha", "Beta")
@@ -81,7 +81,7 @@ Public Class BackupRestoreTests
                folderPath & "]]></ActionMoveToFolderData></ActionMoveToFolder></Actions><Exceptions></Exceptions></Rule>"
     End Function
 
-    ' Job 15: a rule that cannot be restored goes to FailedRules.xml in the last used folder and
+    ' A rule that cannot be restored goes to FailedRules.xml in the last used folder and
     ' the others are restored; a file that is not a rules backup is refused and, even with
     ' Replace chosen, the existing rules stay.
     <Fact> Public Sub FailedRulesAreWrittenAndOtherFilesRefused()
@@ -112,7 +112,7 @@ Public Class BackupRestoreTests
         grid.Dispose()
     End Sub
 
-    ' Job 15: restoring the RWZ of a backup with Replace puts back the client rules.
+    ' Restoring the RWZ of a backup with Replace puts back the client rules.
     <Fact> Public Sub RestoresFromRwz()
         Dim grid As frmGridRules = OpenGrid("Alpha", "Beta")
         Dim dir As String = Folder()

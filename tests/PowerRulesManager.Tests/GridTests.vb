@@ -46,7 +46,7 @@ Friend Module GridTestSteps
 
 End Module
 
-''' <summary>Job 3: the tips window at open.</summary>
+''' <summary>The tips window at open.</summary>
 Public Class TipsTests
 
     <Fact> Public Sub TipsWindowShowsTheNextTipEachOpenUntilTurnedOff()
@@ -74,7 +74,7 @@ Public Class TipsTests
 
 End Class
 
-''' <summary>Job 4: the mailbox box, loading a store's rules, the daily backup.</summary>
+''' <summary>The mailbox box, loading a store's rules, the daily backup.</summary>
 Public Class MailboxTests
 
     <Fact> Public Sub BoxListsStoresWithRulesAndChoosingOneLoadsItsRules()
@@ -102,7 +102,7 @@ Public Class MailboxTests
 
 End Class
 
-''' <summary>Job 5: sorting, the folder and contact views, remembered widths and size.</summary>
+''' <summary>Sorting, the folder and contact views, remembered widths and size.</summary>
 Public Class GridViewTests
 
     <Fact> Public Sub HeaderSortIsRememberedAndReappliedAtTheNextOpen()
@@ -154,7 +154,7 @@ Public Class GridViewTests
 
 End Class
 
-''' <summary>Job 10: Save All, Refresh, and closing with unsaved rules.</summary>
+''' <summary>Save All, Refresh, and closing with unsaved rules.</summary>
 Public Class SaveAllTests
 
     ''' <summary>Moves the first rule down and sets that as the execution order: unsaved rules.</summary>
@@ -219,7 +219,7 @@ Public Class SaveAllTests
 
 End Class
 
-''' <summary>Job 19: the grid's Enabled check box.</summary>
+''' <summary>The grid's Enabled check box.</summary>
 Public Class EnabledTests
 
     <Fact> Public Sub UncheckingEnabledDisablesTheRuleAtSaveAllAndCheckingEnablesIt()
@@ -237,7 +237,7 @@ Public Class EnabledTests
 
 End Class
 
-''' <summary>Jobs 12, 13 and 18: Print, Save As and Help.</summary>
+''' <summary>Print, Save As and Help.</summary>
 Public Class OutputTests
 
     Private Const Header As String = "Order,Enabled,Name,Runs On,Rule Applies When,Conditions,Actions,Exceptions,Short Folder Names,Long Folder Names,Contact"

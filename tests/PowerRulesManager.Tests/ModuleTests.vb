@@ -3,7 +3,7 @@ Imports ElnetoShared
 Imports PowerRulesManager
 Imports Xunit
 
-''' <summary>Jobs 1 and 2: the module in the host, and its button opening the rules grid.</summary>
+''' <summary>The module in the host, and its button opening the rules grid.</summary>
 Public Class ModuleTests
 
     <Fact> Public Sub StartsInTheHostAndShutsDown()

@@ -4,7 +4,7 @@ Imports PowerRulesManager.PowerRulesManagerShared
 Imports Xunit
 Imports Outlook = Microsoft.Office.Interop.Outlook
 
-''' <summary>Jobs 6 and 7: adding and editing a rule in frmRuleEdit, and the CPowerRule parts they rest on.</summary>
+''' <summary>Adding and editing a rule in frmRuleEdit, and the CPowerRule parts they rest on.</summary>
 Public Class RuleEditTests
 
 #Region " Driving frmRuleEdit as a user does "
@@ -124,7 +124,7 @@ Public Class RuleEditTests
 
 #End Region
 
-#Region " Job 6: add rule "
+#Region " Add rule "
 
     <Fact> Public Sub AddRuleThroughPickersAndLinks()
         Dim grid As frmGridRules = OpenGrid("Alpha")
@@ -216,7 +216,7 @@ Public Class RuleEditTests
 
 #End Region
 
-#Region " Job 7: edit rule "
+#Region " Edit rule "
 
     <Fact> Public Sub EditRuleChangesValuesAndInsertsException()
         Dim grid As frmGridRules = OpenGrid("Alpha", "Beta")

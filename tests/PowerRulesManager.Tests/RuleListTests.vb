@@ -4,7 +4,7 @@ Imports C1.Win.C1FlexGrid
 Imports PowerRulesManager
 Imports Xunit
 
-''' <summary>Jobs 8, 9, 11 and 17: delete, reorder, find/replace and run the rules of the grid.</summary>
+''' <summary>Delete, reorder, find/replace and run the rules of the grid.</summary>
 Public Class RuleListTests
 
     Private Shared Sub SelectRows(grid As frmGridRules, ParamArray rows() As Integer)
@@ -19,7 +19,7 @@ Public Class RuleListTests
         Return If(File.Exists(f), File.ReadAllText(f), "")
     End Function
 
-    ' Job 8: the selected rules go after a Yes (button or Delete key), none after a No, and a grid
+    ' The selected rules go after a Yes (button or Delete key), none after a No, and a grid
     ' with unsaved changes refuses to delete.
     <Fact> Public Sub DeletesSelectedRulesAfterConfirmation()
         Dim grid As frmGridRules = OpenGrid("Alpha", "Beta", "Gamma", "Delta")
@@ -56,7 +56,7 @@ Public Class RuleListTests
         grid.Dispose()
     End Sub
 
-    ' Job 9: Move up/down change the grid and keep its columns; Set execution order and Save All
+    ' Move up/down change the grid and keep its columns; Set execution order and Save All
     ' store that order.
     <Fact> Public Sub MovedRulesAreSavedInTheGridOrder()
         Dim grid As frmGridRules = OpenGrid("Alpha", "Beta", "Gamma")
@@ -87,7 +87,7 @@ Public Class RuleListTests
         grid.Dispose()
     End Sub
 
-    ' Job 11: Find next walks the matches down the grid, then says there are no more.
+    ' Find next walks the matches down the grid, then says there are no more.
     <Fact> Public Sub FindNextGoesFromMatchToMatch()
         Dim grid As frmGridRules = OpenGrid("Invoices", "Travel", "Old invoices")
         grid.RibbonTextBoxFind.Text = "invoice"
@@ -109,7 +109,7 @@ Public Class RuleListTests
         grid.Dispose()
     End Sub
 
-    ' Job 11: Replace a folder in the selected rules (read by their Order column on a sorted grid),
+    ' Replace a folder in the selected rules (read by their Order column on a sorted grid),
     ' OK saves them; the others keep theirs.
     <Fact> Public Sub ReplacesTheFolderOfTheSelectedRules()
         Dim grid As frmGridRules = OpenGrid("Alpha", "Beta", "Gamma")
@@ -146,7 +146,7 @@ Public Class RuleListTests
         grid.Dispose()
     End Sub
 
-    ' Job 17: Execute all runs every rule on the chosen folder; Execute selected on a sorted grid
+    ' Execute all runs every rule on the chosen folder; Execute selected on a sorted grid
     ' runs the row's own rule; both with subfolders and the chosen option.
     <Fact> Public Sub ExecutesAllOrTheSelectedRuleOnTheFolder()
         Dim grid As frmGridRules = OpenGrid("Alpha", "Beta", "Gamma")

@@ -8,7 +8,7 @@ Imports Xunit
 Imports Outlook = Microsoft.Office.Interop.Outlook
 
 ''' <summary>
-''' Job 16: the Validate buttons of the rules grid (marks in the cells, the fix question, what a fix
+''' The Validate buttons of the rules grid (marks in the cells, the fix question, what a fix
 ''' saves), then the checks they rest on: CPowerRule.Invalid, AreConditionsIdentical, CRulesCleaner.
 ''' </summary>
 Public Class ValidationTests
