@@ -302,9 +302,9 @@ ErrorHandler:
     Private Function LoadRulesForStore(ByVal myWantedStoreName As String, Optional ByVal refreshGridWanted As Boolean = False) As Boolean
         'Loads m_olrules with the rules of a store
         Dim myOLStores As Outlook.Stores
-        Dim myStores As Outlook.Store
+        Dim myStore As Outlook.Store
         Dim myRules As Outlook.Rules
-        Dim myStoresCount As Integer
+        Dim myStoreIndex As Integer
         Dim myOutlookNameSpace As Outlook.NameSpace
         Dim alreadyLoadedRules As Boolean = False
         Dim allOK As Boolean
@@ -313,13 +313,13 @@ ErrorHandler:
 
         myOutlookNameSpace = m_olApp.GetNamespace("MAPI")
         myOLStores = myOutlookNameSpace.Stores
-        For myStoresCount = 1 To myOLStores.Count
-            myStores = myOLStores.Item(myStoresCount)
+        For myStoreIndex = 1 To myOLStores.Count
+            myStore = myOLStores.Item(myStoreIndex)
             ' Option Compare Text makes the name match case-insensitive.
-            If myStores.DisplayName = myWantedStoreName Then
+            If myStore.DisplayName = myWantedStoreName Then
                 On Error Resume Next
                 Err.Clear()
-                myRules = myStores.GetRules
+                myRules = myStore.GetRules
                 ' If GetRules fails on the chosen store, rules are taken from the store
                 ' CRulesCleaner picks. That store's name and the current user address are saved as
                 ' well.
@@ -328,13 +328,13 @@ ErrorHandler:
                     Dim myRuleCleaner As PowerRulesManagerShared.CRulesCleaner
                     myRuleCleaner = New PowerRulesManagerShared.CRulesCleaner
                     allOK = myRuleCleaner.GetStore(myOutlookNameSpace)
-                    myStores = myRuleCleaner.olStore
-                    Dim myStoreName As String = myStores.DisplayName
+                    myStore = myRuleCleaner.olStore
+                    Dim myStoreName As String = myStore.DisplayName
                     SaveSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "StoreName", myStoreName)
                     Dim myUserName As String
                     myUserName = myOutlookNameSpace.CurrentUser.Address
                     SaveSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "CurrentUserAddress", myUserName)
-                    myRules = myStores.GetRules
+                    myRules = myStore.GetRules
                     myRuleCleaner = Nothing
                 End If
                 On Error GoTo ErrorHandler
@@ -343,7 +343,7 @@ ErrorHandler:
                     m_olRules = Nothing
                     m_olRules = myRules
                     ' The name of the store the rules came from is saved, so it is restored at the next start.
-                    SaveSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "StoreName", myStores.DisplayName)
+                    SaveSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "StoreName", myStore.DisplayName)
                     If refreshGridWanted = True Then
                         InitializeGrid()
                         alreadyLoadedRules = FillGrid()
@@ -357,7 +357,7 @@ ErrorHandler:
                 End If
             End If
 
-            myStores = Nothing
+            myStore = Nothing
         Next
         myOLStores = Nothing
         myOutlookNameSpace = Nothing

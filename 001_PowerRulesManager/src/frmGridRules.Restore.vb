@@ -69,7 +69,7 @@ EH:
         Dim sr As StreamReader
         Dim sXML As String
         Dim bOk As Boolean
-        Dim fwtermFrm As frmRestoreTypeWanted
+        Dim restoreTypeFrm As frmRestoreTypeWanted
         Dim restoreChoice As MsgBoxResult
         Dim sFileType As String
         Dim bDeleteFirst As Boolean
@@ -77,9 +77,9 @@ EH:
         sFileName = LoadFromFile(CYSUtil.YSUtil_GetUserDefaultFolder(False) & "Rules")
         If sFileName = "" Then Exit Sub
 
-        fwtermFrm = New frmRestoreTypeWanted
-        restoreChoice = fwtermFrm.ShowDialog()
-        fwtermFrm.Dispose()
+        restoreTypeFrm = New frmRestoreTypeWanted
+        restoreChoice = restoreTypeFrm.ShowDialog()
+        restoreTypeFrm.Dispose()
         If restoreChoice = MsgBoxResult.Cancel Then Exit Sub
         ' The dialog result is compared with MsgBoxResult. This works because Cancel (2) and Yes
         ' (6) have the same values in DialogResult and MsgBoxResult. Any result other than Yes or
@@ -230,7 +230,7 @@ EH:
         Dim sRuleType As String
         Dim bExecutionOrder As Integer
         Dim bStopProcessing As Boolean
-        Dim bWasShared As Boolean
+        Dim bFailed As Boolean
         Dim bConditionsWereRestored As Boolean
         Dim bActionsWereRestored As Boolean
         Dim bExceptionsWereRestored As Boolean
@@ -361,7 +361,7 @@ EH:
                 End If
 
                 If Not olRule Is Nothing Then
-                    bWasShared = False
+                    bFailed = False
                     olRule.Enabled = bEnabled
 
                     'client said it was no longer important to make sure the execution order was exactly as stored in the file earlier.
@@ -373,19 +373,19 @@ EH:
                     ' removed below.
                     olRule.ExecutionOrder = m_olRules.Count
                     If Err.Number <> 0 Then
-                        bWasShared = True
+                        bFailed = True
                         Err.Clear()
                     End If
                     On Error GoTo EH
 
-                    If bWasShared Then
+                    If bFailed Then
                         Call PowerRulesManagerShared.GlobalShared.WriteToLog("ReadFromXML", "Warning: Rule failed to be restored. Attempted execution order: " & m_olRules.Count)
                     End If
 
                     ' The stages are chained. Actions are restored only if conditions succeeded,
-                    ' and exceptions only if both earlier stages succeeded. bWasShared is the
+                    ' and exceptions only if both earlier stages succeeded. bFailed is the
                     ' single failure flag for all of them.
-                    If bWasShared = False Then
+                    If bFailed = False Then
                         'Restore the Conditions Subnode
                         sLastActionFromCode = CStr(26)
 
@@ -395,18 +395,18 @@ EH:
                         itemNode = nodeItem.ChildNodes.Item(5)
                         bOk = rule.RestoreConditionsFromNode(olRule, itemNode, bConditionsWereRestored)
                         If bOk = False Or bConditionsWereRestored = False Then
-                            bWasShared = True
+                            bFailed = True
                             Call PowerRulesManagerShared.GlobalShared.WriteToLog("ReadFromXML", "Warning: Rule failed to be restored because of conditions.")
                         End If
                         itemNode = Nothing
                         sLastActionFromCode = CStr(30)
 
                         'Check if Conditions Subnode failed to be restored. If so, Actions node is not injected
-                        If bWasShared = False Then
+                        If bFailed = False Then
                             itemNode = nodeItem.ChildNodes.Item(6)
                             bOk = rule.RestoreActionsFromNode(olRule, itemNode, bActionsWereRestored)
                             If bOk = False Or bActionsWereRestored = False Then
-                                bWasShared = True
+                                bFailed = True
                                 Call PowerRulesManagerShared.GlobalShared.WriteToLog("ReadFromXML", "Warning: Rule failed to be restored because of actions.")
                             End If
                             itemNode = Nothing
@@ -416,11 +416,11 @@ EH:
                         sLastActionFromCode = CStr(32)
 
                         'Check if either Conditions or Actions node failed to be restored. If so, Exceptions node is not injected
-                        If bWasShared = False Then
+                        If bFailed = False Then
                             itemNode = nodeItem.ChildNodes.Item(7)
                             bOk = rule.RestoreExceptionsFromNode(olRule, itemNode, bExceptionsWereRestored)
                             If bOk = False Or bExceptionsWereRestored = False Then
-                                bWasShared = True
+                                bFailed = True
                                 Call PowerRulesManagerShared.GlobalShared.WriteToLog("ReadFromXML", "Warning: Rule failed to be restored because of exceptions.")
                             End If
                             itemNode = Nothing
@@ -432,7 +432,7 @@ EH:
 
                     ' The failed node's original XML is kept as it was in the file so that it can
                     ' be recovered by hand later.
-                    If bWasShared Then
+                    If bFailed Then
                         If sFailedRuleNames = "" Then
                             sFailedRuleNames = Normalize(nodeItem.OuterXml)
                         Else

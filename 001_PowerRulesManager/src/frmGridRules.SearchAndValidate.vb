@@ -554,7 +554,7 @@ ErrHandler:
         Dim idex As Integer
         Dim otherRule As Integer
         Dim delRuleSet As SortedSet(Of Integer)
-        Dim wanttest As Boolean
+        Dim ruleFound As Boolean
         Dim rulesToOrder() As Integer
         Dim r As Integer
         Dim conditions As Outlook.RuleConditions
@@ -586,7 +586,7 @@ ErrHandler:
 
             For idex = isize To 1 Step -1
                 otherRule = rulesToOrder(idex - 1)
-                wanttest = False
+                ruleFound = False
                 'delete the rule
                 WriteToLog("DuplicateRuleRemover", "Looking to remove rule " & otherRule)
                 For r = m_olRules.Count To 1 Step -1
@@ -594,12 +594,12 @@ ErrHandler:
                     If rule.ExecutionOrder = otherRule Then
                         WriteToLog("DuplicateRuleRemover", "Removing rule " & rule.ExecutionOrder & " (" & rule.Name & ")")
                         m_olRules.Remove(otherRule)
-                        wanttest = True
+                        ruleFound = True
                         Exit For
                     End If
                     rule = Nothing
                 Next r
-                If wanttest = False Then
+                If ruleFound = False Then
                     WriteToLog("DuplicateRuleRemover", "*** Could not find rule " & otherRule)
                 End If
 
