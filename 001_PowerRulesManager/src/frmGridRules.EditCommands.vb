@@ -606,11 +606,11 @@ ErrorHandler:
         If Me.RibbonToggleButtonViewByFolders.Pressed Then
             m_FolderNamesVisible = True
             ' The folder view shows and hides columns 9 and 10 together.
-            Me.grdRules.Cols(9).Visible = True
+            Me.grdRules.Cols(m_colShortFolderNames).Visible = True
             Me.grdRules.Cols(m_colLongFolderNames).Visible = True
         Else
             m_FolderNamesVisible = False
-            Me.grdRules.Cols(9).Visible = False
+            Me.grdRules.Cols(m_colShortFolderNames).Visible = False
             Me.grdRules.Cols(m_colLongFolderNames).Visible = False
         End If
 
@@ -620,10 +620,10 @@ ErrorHandler:
 
         If Me.RibbonToggleButtonViewByContacts.Pressed Then
             m_ContactNamesVisible = True
-            Me.grdRules.Cols(11).Visible = True
+            Me.grdRules.Cols(m_colContactNames).Visible = True
         Else
             m_ContactNamesVisible = False
-            Me.grdRules.Cols(11).Visible = False
+            Me.grdRules.Cols(m_colContactNames).Visible = False
         End If
 
     End Sub

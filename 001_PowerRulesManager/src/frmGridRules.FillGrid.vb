@@ -195,47 +195,47 @@ Partial Public Class frmGridRules
         iError = 46
         ' Grid column 0 is the fixed column, so columns 1 to 11 follow the DataTable columns in
         ' the order added. Only column 2 (Enabled) can be edited.
-        Me.grdRules.Cols(1).AllowEditing = False
-        Me.grdRules.Cols(2).AllowEditing = True
-        Me.grdRules.Cols(3).AllowEditing = False
-        Me.grdRules.Cols(4).AllowEditing = False
-        Me.grdRules.Cols(5).AllowEditing = False
-        Me.grdRules.Cols(6).AllowEditing = False
-        Me.grdRules.Cols(7).AllowEditing = False
-        Me.grdRules.Cols(8).AllowEditing = False
-        Me.grdRules.Cols(9).AllowEditing = False
+        Me.grdRules.Cols(m_colOrder).AllowEditing = False
+        Me.grdRules.Cols(m_colEnabled).AllowEditing = True
+        Me.grdRules.Cols(m_colName).AllowEditing = False
+        Me.grdRules.Cols(m_colRunsLocally).AllowEditing = False
+        Me.grdRules.Cols(m_colRuleType).AllowEditing = False
+        Me.grdRules.Cols(m_colConditions).AllowEditing = False
+        Me.grdRules.Cols(m_colActions).AllowEditing = False
+        Me.grdRules.Cols(m_colExceptions).AllowEditing = False
+        Me.grdRules.Cols(m_colShortFolderNames).AllowEditing = False
         Me.grdRules.Cols(m_colLongFolderNames).AllowEditing = False
-        Me.grdRules.Cols(9).AllowEditing = False
+        Me.grdRules.Cols(m_colShortFolderNames).AllowEditing = False
         Me.grdRules.Cols(m_colLongFolderNames).AllowEditing = False
-        Me.grdRules.Cols(11).AllowEditing = False
+        Me.grdRules.Cols(m_colContactNames).AllowEditing = False
         iError = 48
         If m_ContactNamesVisible = True Then
-            Me.grdRules.Cols(11).Visible = True
+            Me.grdRules.Cols(m_colContactNames).Visible = True
         Else
-            Me.grdRules.Cols(11).Visible = False
+            Me.grdRules.Cols(m_colContactNames).Visible = False
         End If
         iError = 50
         If m_FolderNamesVisible = True Then
-            Me.grdRules.Cols(9).Visible = True
+            Me.grdRules.Cols(m_colShortFolderNames).Visible = True
             Me.grdRules.Cols(m_colLongFolderNames).Visible = True
         Else
-            Me.grdRules.Cols(9).Visible = False
+            Me.grdRules.Cols(m_colShortFolderNames).Visible = False
             Me.grdRules.Cols(m_colLongFolderNames).Visible = False
         End If
         iError = 52
         ' Widths are stored under keys such as "ColumnWidth3"; the default applies until a width
         ' is saved, for example 200 for Name.
-        Me.grdRules.Cols(1).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & 1, 40)
-        Me.grdRules.Cols(2).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & 2, 50)
-        Me.grdRules.Cols(3).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & 3, 200)
-        Me.grdRules.Cols(4).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & 4, 50)
-        Me.grdRules.Cols(5).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & 5, 110)
-        Me.grdRules.Cols(6).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & 6, 250)
-        Me.grdRules.Cols(7).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & 7, 250)
-        Me.grdRules.Cols(8).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & 8, 100)
-        Me.grdRules.Cols(9).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & 9, 100)
+        Me.grdRules.Cols(m_colOrder).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & m_colOrder, 40)
+        Me.grdRules.Cols(m_colEnabled).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & m_colEnabled, 50)
+        Me.grdRules.Cols(m_colName).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & m_colName, 200)
+        Me.grdRules.Cols(m_colRunsLocally).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & m_colRunsLocally, 50)
+        Me.grdRules.Cols(m_colRuleType).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & m_colRuleType, 110)
+        Me.grdRules.Cols(m_colConditions).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & m_colConditions, 250)
+        Me.grdRules.Cols(m_colActions).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & m_colActions, 250)
+        Me.grdRules.Cols(m_colExceptions).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & m_colExceptions, 100)
+        Me.grdRules.Cols(m_colShortFolderNames).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & m_colShortFolderNames, 100)
         Me.grdRules.Cols(m_colLongFolderNames).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & m_colLongFolderNames, 100)
-        Me.grdRules.Cols(11).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & 11, 100)
+        Me.grdRules.Cols(m_colContactNames).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & m_colContactNames, 100)
 
         iError = 54
 

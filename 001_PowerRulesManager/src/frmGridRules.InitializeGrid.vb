@@ -30,82 +30,82 @@ Partial Public Class frmGridRules
         grdRules.Cols(0).DataType = GetType(System.Int32)
         grdRules.Cols(0).AllowSorting = False
 
-        grdRules.Cols(1).Caption = "Order"
-        grdRules.Cols(1).Name = "Order"
-        grdRules.Cols(1).Visible = True
-        grdRules.Cols(1).DataType = GetType(System.Int32)
+        grdRules.Cols(m_colOrder).Caption = "Order"
+        grdRules.Cols(m_colOrder).Name = "Order"
+        grdRules.Cols(m_colOrder).Visible = True
+        grdRules.Cols(m_colOrder).DataType = GetType(System.Int32)
         ' Saved widths are keyed by column index, so "ColumnWidth" & 1 reads "ColumnWidth1", and
         ' 40 is used when nothing is saved. The setting comes back as a string, so a non-numeric
         ' value raises an error and jumps to ErrHandler.
-        grdRules.Cols(1).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & 1, 40)
-        grdRules.Cols(1).AllowEditing = False
-        grdRules.Cols(1).AllowSorting = True
+        grdRules.Cols(m_colOrder).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & m_colOrder, 40)
+        grdRules.Cols(m_colOrder).AllowEditing = False
+        grdRules.Cols(m_colOrder).AllowSorting = True
 
-        grdRules.Cols(2).Caption = "Enabled"
-        grdRules.Cols(2).Name = "Enabled"
-        grdRules.Cols(2).Visible = True
-        grdRules.Cols(2).DataType = GetType(System.Boolean)
-        grdRules.Cols(2).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & 2, 50)
-        grdRules.Cols(2).AllowEditing = True
-        grdRules.Cols(2).AllowSorting = True
+        grdRules.Cols(m_colEnabled).Caption = "Enabled"
+        grdRules.Cols(m_colEnabled).Name = "Enabled"
+        grdRules.Cols(m_colEnabled).Visible = True
+        grdRules.Cols(m_colEnabled).DataType = GetType(System.Boolean)
+        grdRules.Cols(m_colEnabled).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & m_colEnabled, 50)
+        grdRules.Cols(m_colEnabled).AllowEditing = True
+        grdRules.Cols(m_colEnabled).AllowSorting = True
 
-        grdRules.Cols(3).Caption = "Name"
-        grdRules.Cols(3).Name = "Name"
-        grdRules.Cols(3).Visible = True
-        grdRules.Cols(3).DataType = GetType(System.String)
-        grdRules.Cols(3).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & 3, 200)
-        grdRules.Cols(3).AllowEditing = False
-        grdRules.Cols(3).AllowSorting = True
+        grdRules.Cols(m_colName).Caption = "Name"
+        grdRules.Cols(m_colName).Name = "Name"
+        grdRules.Cols(m_colName).Visible = True
+        grdRules.Cols(m_colName).DataType = GetType(System.String)
+        grdRules.Cols(m_colName).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & m_colName, 200)
+        grdRules.Cols(m_colName).AllowEditing = False
+        grdRules.Cols(m_colName).AllowSorting = True
 
-        grdRules.Cols(4).Caption = "Runs On"
-        grdRules.Cols(4).Name = "RunsOn"
-        grdRules.Cols(4).Visible = True
-        grdRules.Cols(4).DataType = GetType(System.String)
-        grdRules.Cols(4).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & 4, 50)
-        grdRules.Cols(4).AllowEditing = False
-        grdRules.Cols(4).AllowSorting = True
+        grdRules.Cols(m_colRunsLocally).Caption = "Runs On"
+        grdRules.Cols(m_colRunsLocally).Name = "RunsOn"
+        grdRules.Cols(m_colRunsLocally).Visible = True
+        grdRules.Cols(m_colRunsLocally).DataType = GetType(System.String)
+        grdRules.Cols(m_colRunsLocally).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & m_colRunsLocally, 50)
+        grdRules.Cols(m_colRunsLocally).AllowEditing = False
+        grdRules.Cols(m_colRunsLocally).AllowSorting = True
 
-        grdRules.Cols(5).Caption = "Rule Applies When"
-        grdRules.Cols(5).Name = "RuleAppliesWhen"
-        grdRules.Cols(5).Visible = True
-        grdRules.Cols(5).DataType = GetType(System.String)
-        grdRules.Cols(5).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & 5, 110)
-        grdRules.Cols(5).AllowEditing = False
-        grdRules.Cols(5).AllowSorting = True
+        grdRules.Cols(m_colRuleType).Caption = "Rule Applies When"
+        grdRules.Cols(m_colRuleType).Name = "RuleAppliesWhen"
+        grdRules.Cols(m_colRuleType).Visible = True
+        grdRules.Cols(m_colRuleType).DataType = GetType(System.String)
+        grdRules.Cols(m_colRuleType).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & m_colRuleType, 110)
+        grdRules.Cols(m_colRuleType).AllowEditing = False
+        grdRules.Cols(m_colRuleType).AllowSorting = True
 
-        grdRules.Cols(6).Caption = "Conditions"
-        grdRules.Cols(6).Name = "Conditions"
-        grdRules.Cols(6).Visible = True
-        grdRules.Cols(6).DataType = GetType(System.String)
-        grdRules.Cols(6).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & 6, 250)
-        grdRules.Cols(6).AllowEditing = False
-        grdRules.Cols(6).AllowSorting = True
+        grdRules.Cols(m_colConditions).Caption = "Conditions"
+        grdRules.Cols(m_colConditions).Name = "Conditions"
+        grdRules.Cols(m_colConditions).Visible = True
+        grdRules.Cols(m_colConditions).DataType = GetType(System.String)
+        grdRules.Cols(m_colConditions).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & m_colConditions, 250)
+        grdRules.Cols(m_colConditions).AllowEditing = False
+        grdRules.Cols(m_colConditions).AllowSorting = True
 
-        grdRules.Cols(7).Caption = "Actions"
-        grdRules.Cols(7).Name = "Actions"
-        grdRules.Cols(7).Visible = True
-        grdRules.Cols(7).DataType = GetType(System.String)
-        grdRules.Cols(7).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & 7, 250)
-        grdRules.Cols(7).AllowEditing = False
-        grdRules.Cols(7).AllowSorting = True
+        grdRules.Cols(m_colActions).Caption = "Actions"
+        grdRules.Cols(m_colActions).Name = "Actions"
+        grdRules.Cols(m_colActions).Visible = True
+        grdRules.Cols(m_colActions).DataType = GetType(System.String)
+        grdRules.Cols(m_colActions).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & m_colActions, 250)
+        grdRules.Cols(m_colActions).AllowEditing = False
+        grdRules.Cols(m_colActions).AllowSorting = True
 
-        grdRules.Cols(8).Caption = "Exceptions"
-        grdRules.Cols(8).Name = "Exceptions"
-        grdRules.Cols(8).Visible = True
-        grdRules.Cols(8).DataType = GetType(System.String)
-        grdRules.Cols(8).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & 8, 100)
-        grdRules.Cols(8).AllowEditing = False
-        grdRules.Cols(8).AllowSorting = True
+        grdRules.Cols(m_colExceptions).Caption = "Exceptions"
+        grdRules.Cols(m_colExceptions).Name = "Exceptions"
+        grdRules.Cols(m_colExceptions).Visible = True
+        grdRules.Cols(m_colExceptions).DataType = GetType(System.String)
+        grdRules.Cols(m_colExceptions).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & m_colExceptions, 100)
+        grdRules.Cols(m_colExceptions).AllowEditing = False
+        grdRules.Cols(m_colExceptions).AllowSorting = True
 
-        grdRules.Cols(9).Caption = "Short Folder Names"
-        grdRules.Cols(9).Name = "ShortFolders"
+        grdRules.Cols(m_colShortFolderNames).Caption = "Short Folder Names"
+        grdRules.Cols(m_colShortFolderNames).Name = "ShortFolders"
         ' Columns 9 to 11 are hidden but still defined and typed, so their data is still loaded
         ' and sortable.
-        grdRules.Cols(9).Visible = False
-        grdRules.Cols(9).DataType = GetType(System.String)
-        grdRules.Cols(9).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & 9, 100)
-        grdRules.Cols(9).AllowEditing = False
-        grdRules.Cols(9).AllowSorting = True
+        grdRules.Cols(m_colShortFolderNames).Visible = False
+        grdRules.Cols(m_colShortFolderNames).DataType = GetType(System.String)
+        grdRules.Cols(m_colShortFolderNames).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & m_colShortFolderNames, 100)
+        grdRules.Cols(m_colShortFolderNames).AllowEditing = False
+        grdRules.Cols(m_colShortFolderNames).AllowSorting = True
 
         '--------------------------------------------------------------------------------
         grdRules.Cols(m_colLongFolderNames).Caption = "Long Folder Names"
@@ -113,18 +113,18 @@ Partial Public Class frmGridRules
         grdRules.Cols(m_colLongFolderNames).Visible = False
         grdRules.Cols(m_colLongFolderNames).DataType = GetType(System.String)
         grdRules.Cols(m_colLongFolderNames).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & m_colLongFolderNames, 100)
-        grdRules.Cols(10).Width = 100
+        grdRules.Cols(m_colLongFolderNames).Width = 100
         grdRules.Cols(m_colLongFolderNames).AllowEditing = False
         grdRules.Cols(m_colLongFolderNames).AllowSorting = True
         '--------------------------------------------------------------------------------
 
-        grdRules.Cols(11).Caption = "Contact"
-        grdRules.Cols(11).Name = "Contact"
-        grdRules.Cols(11).Visible = False
-        grdRules.Cols(11).DataType = GetType(System.String)
-        grdRules.Cols(11).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & 11, 100)
-        grdRules.Cols(11).AllowEditing = False
-        grdRules.Cols(11).AllowSorting = True
+        grdRules.Cols(m_colContactNames).Caption = "Contact"
+        grdRules.Cols(m_colContactNames).Name = "Contact"
+        grdRules.Cols(m_colContactNames).Visible = False
+        grdRules.Cols(m_colContactNames).DataType = GetType(System.String)
+        grdRules.Cols(m_colContactNames).Width = GetSetting(CYSUtil.YSUtil_GetAppTitle, "PowerRulesManager", "ColumnWidth" & m_colContactNames, 100)
+        grdRules.Cols(m_colContactNames).AllowEditing = False
+        grdRules.Cols(m_colContactNames).AllowSorting = True
 
         ' The default height follows the system menu height. For example, a MenuHeight of 20 gives
         ' 17-pixel rows.

@@ -531,7 +531,7 @@ ErrHandler:
             End If
 
             ' Show is modeless, so FixChosen reads this type later, when the user answers.
-            m_ruleViolatorsType = 1
+            m_ruleViolatorsType = m_ruleViolatorsTypeDuplicateRules
             m_myFrmFixWanted.Show()
         Else
             MsgBox("There were no duplicate rules found.", MsgBoxStyle.OkOnly, "Power Rules Manager")
@@ -563,7 +563,7 @@ ErrHandler:
             Exit Sub
         End If
 
-        If m_ruleViolatorsType = 1 Then
+        If m_ruleViolatorsType = m_ruleViolatorsTypeDuplicateRules Then
             'Need to remove duplicate rules
             delRuleSet = New SortedSet(Of Integer)
             For idex = 0 To m_ruleViolators.Count - 1
@@ -604,7 +604,7 @@ ErrHandler:
                 End If
 
             Next idex
-        ElseIf m_ruleViolatorsType = 2 Then
+        ElseIf m_ruleViolatorsType = m_ruleViolatorsTypeStopProcessingMoreRules Then
             'Need to disable any rules with like recipients, but differing names
             For idex = 0 To m_ruleViolators.Count - 1
                 violator = m_ruleViolators(idex)
@@ -614,7 +614,7 @@ ErrHandler:
                 powerRule = Nothing
                 rule = Nothing
             Next idex
-        ElseIf m_ruleViolatorsType = 4 Then
+        ElseIf m_ruleViolatorsType = m_ruleViolatorsTypeConsolidateRules Then
             'Consolidate rules
             For idex = m_ruleViolators.Count - 1 To 0 Step -1
                 SetStatusText("Consolidating rule " & (m_ruleViolators.Count - idex) & " of " & m_ruleViolators.Count)

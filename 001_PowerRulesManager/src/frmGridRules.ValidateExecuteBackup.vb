@@ -85,7 +85,7 @@ onto_next_row:
             End If
             ' Records which check filled the list: 2 for missing stop-processing steps, 4 for
             ' consolidation candidates.
-            m_ruleViolatorsType = 2
+            m_ruleViolatorsType = m_ruleViolatorsTypeStopProcessingMoreRules
             m_myFrmFixWanted.Show()
         Else
             MsgBox("There were no rules found with a Move action and without a Stop Processing More Rules action.", , "Power Rules Manager")
@@ -296,7 +296,7 @@ CatchException:
             Else
                 m_myFrmFixWanted.ViolationDescription = "There were " & m_ruleViolators.Count & " rules found that could be consolidated.  Would you like to consolidate them?"
             End If
-            m_ruleViolatorsType = 4
+            m_ruleViolatorsType = m_ruleViolatorsTypeConsolidateRules
             m_myFrmFixWanted.Show()
         Else
             MsgBox("There were no rules that could be consolidated found.", , "Power Rules Manager")
