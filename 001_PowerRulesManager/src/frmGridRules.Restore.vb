@@ -316,7 +316,7 @@ EH:
 
                 itemNode = nodeItem.ChildNodes.Item(1)
                 Call PowerRulesManagerShared.GlobalShared.WriteToLog("ReadFromXML", itemNode.Name & nI & ": " & itemNode.InnerText)
-                bExecutionOrder = CInt(CStr(itemNode.InnerText))
+                bExecutionOrder = CInt(itemNode.InnerText)
                 itemNode = Nothing
 
                 sLastActionFromCode = CStr(18)
