@@ -284,7 +284,7 @@ ErrHandler:
         psi = New Process
         psi.StartInfo.FileName = outFilePath
         psi.StartInfo.UseShellExecute = True
-        psi.StartInfo.WorkingDirectory = System.IO.Path.GetFullPath(outFilePath)
+        psi.StartInfo.WorkingDirectory = System.IO.Path.GetDirectoryName(outFilePath)
         psi.Start()
 
         Exit Sub
@@ -450,11 +450,11 @@ ErrHandler:
         m_ruleViolators = New ObjectModel.Collection(Of CRuleViolator)
 
         errorLine = 2
-        grdRules.Sort(C1.Win.C1FlexGrid.SortFlags.Ascending, 6, 7)
+        grdRules.Sort(C1.Win.C1FlexGrid.SortFlags.Ascending, 5, 8)
 
         errorLine = 4
-        ' Starts at row 1, so row 0 is never compared. Only neighbours after the sort on columns 6
-        ' and 7 are checked.
+        ' Starts at row 1, so row 0 is never compared. Only neighbours after the sort on columns 5
+        ' to 8 are checked.
         For rowIndex = 1 To grdRules.Rows.Count - 2
             errorLine = 6
             currRow = grdRules.Rows(rowIndex)

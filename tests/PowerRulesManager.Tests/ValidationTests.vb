@@ -32,15 +32,19 @@ Public Class ValidationTests
     <Fact> Public Sub DuplicatesFixRemovesTheLaterCopy()
         Dim grid As frmGridRules = Open(Sub(rules, f)
                                             AddRule(rules, "Bills", "Invoice", f("Receipts"))
+                                            AddRule(rules, "Bills unless CC", "Invoice", f("Receipts")).Exceptions.CC.Enabled = True
                                             AddRule(rules, "Travel", "Trip", f("Receipts"))
                                             AddRule(rules, "Bills again", "Invoice", f("Receipts"))
                                         End Sub)
-        grid.RibbonButtonValidateDuplicates.PerformClick()
-        Assert.Equal({"1/1: This rule is identical to rule 3"}, Marks(grid))
+        ' The rule that differs only in its exception must not keep the two copies apart.
+        Using Answering("OK", New List(Of String))
+            grid.RibbonButtonValidateDuplicates.PerformClick()
+        End Using
+        Assert.Equal({"1/1: This rule is identical to rule 4"}, Marks(grid))
         Assert.Equal("There was 1 duplicate rule that was found.  Would you like to have it removed?", FixQuestion().lblViolationDescription.Text)
 
         FixQuestion().cmdYes.PerformClick()
-        Assert.Equal({"Bills", "Travel"}, SavedNames())
+        Assert.Equal({"Bills", "Bills unless CC", "Travel"}, SavedNames())
         Assert.Empty(Marks(grid))
         Assert.Null(FixQuestion())
         Assert.Equal("Status: Ready", grid.lblStatus.Text)
