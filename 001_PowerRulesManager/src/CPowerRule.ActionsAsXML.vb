@@ -3,7 +3,7 @@ Imports ElnetoShared.CYSUtil
 Imports ElnetoShared.Utility
 
 Partial Public Class CPowerRule
-    Inherits Outlook.Rule
+    Implements Outlook.Rule
 
 
     ''' <summary>

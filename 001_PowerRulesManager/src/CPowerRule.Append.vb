@@ -195,14 +195,13 @@ Partial Public Class CPowerRule
                             If Not objConditions.SenderInAddressList.AddressList Is Nothing Then
                                 ' if the address list is not empty or null,
                                 ' then it must be the same address list to perform a similarity check
-                                olOriginalAddressList = CObj(objConditions.SenderInAddressList.AddressList).item(0)
-                                ' If the given rule has no address list this call raises, and the
-                                ' handler makes the function return False.
-                                olGivenAddressList = CObj(theGivenConditions.SenderInAddressList.AddressList).item(0)
+                                olOriginalAddressList = objConditions.SenderInAddressList.AddressList
+                                ' If the given rule has no address list, reading its Name below
+                                ' raises, and the handler makes the function return False.
+                                olGivenAddressList = theGivenConditions.SenderInAddressList.AddressList
 
                                 ' Under Option Compare Text the list names are compared without
-                                ' regard to case, and only the first address list on each side is
-                                ' checked.
+                                ' regard to case.
                                 If olOriginalAddressList.Name = olGivenAddressList.Name Then
                                     objConditions.SenderInAddressList.Enabled = True
                                 Else

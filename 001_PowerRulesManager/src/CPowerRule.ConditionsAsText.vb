@@ -306,7 +306,7 @@ ProcError:
                     Dim theSenderInAddrListCondition As Outlook.SenderInAddressListRuleCondition = theRuleConditions.SenderInAddressList
                     If theSenderInAddrListCondition.Enabled = True Then
                         Dim theAddressList As Object = theSenderInAddrListCondition.AddressList
-                        theAddr = FetchAddressListNamesFromList(theAddressList)
+                        theAddr = FetchAddressListNamesFromList(New Outlook.AddressList() {theAddressList})
                         theConditions = theConditions & theStr & _
                                        "sender is in the address list specified by " & theAddr
                     End If

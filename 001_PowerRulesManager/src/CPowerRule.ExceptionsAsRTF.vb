@@ -473,7 +473,7 @@ Partial Public Class CPowerRule : Implements Outlook.Rule
                             If addressListObject Is Nothing Or allExceptionsWanted Then
                                 rtfExRuleAsText.InsertLink("address list", "Exception::AddressList::" & ct.ToString & "::New")
                             Else
-                                ra = FetchAddressListNamesFromList(addressListObject)
+                                ra = FetchAddressListNamesFromList(New Outlook.AddressList() {addressListObject})
                                 rtfExRuleAsText.InsertLink(ra, "Exception::AddressList::" & ct.ToString & "::" & ra)
                             End If
                             bFirstExceptionSpecified = True

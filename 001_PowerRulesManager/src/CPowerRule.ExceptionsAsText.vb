@@ -296,12 +296,12 @@ Partial Public Class CPowerRule
 
             ElseIf olExceptionCondition.ConditionType = Outlook.OlRuleConditionType.olConditionSenderInAddressBook Then
                 'The Exceptions are based on sender being in an Address Book.
-                Dim olAddrList() As Outlook.AddressList
+                Dim olAddrList As Outlook.AddressList
                 olSenderInAddressListPhrase = olExceptions.SenderInAddressList   'Gets a SenderInAddressListRuleCondition reference.
                 If olSenderInAddressListPhrase.Enabled Then
                     'Extract the distribution list names for this object.
                     olAddrList = olSenderInAddressListPhrase.AddressList
-                    strValue = FetchAddressListNamesFromList(olAddrList)
+                    strValue = FetchAddressListNamesFromList({olAddrList})
                     strExceptionsText = strExceptionsText & strExceptionQuestion & "sender is in the address list specified by " & strValue
                 End If
                 olSenderInAddressListPhrase = Nothing

@@ -346,18 +346,21 @@ Partial Public Class CPowerRule
                     If RulCondAdrList.Enabled Then
                         xRet = xRet & vbNewLine & "  <ExceptionSenderInAddressBook Enabled=""True"">"
                         AdrL = RulCondAdrList.AddressList
-                        For index = 0 To AdrL.Length - 1
-                            Addr = AdrL(index)
+                        If IsArray(AdrL) Then
+                            For index = 0 To AdrL.Length - 1
+                                Addr = AdrL(index)
+                                xRet = xRet & vbNewLine & "    <ExceptionSenderInAddressBookData" & _
+                                                CStr(index) & "><![CDATA[" & _
+                                                XMLEncode(Addr.Name()) & "]]></ExceptionSenderInAddressBookData" & _
+                                                CStr(index) & ">"
+                            Next
+                        Else
+                            Addr = RulCondAdrList.AddressList
                             xRet = xRet & vbNewLine & "    <ExceptionSenderInAddressBookData" & _
-                                            CStr(index) & "><![CDATA[" & _
-                                            XMLEncode(Addr.Name()) & "]]></ExceptionSenderInAddressBookData" & _
-                                            CStr(index) & ">"
-                        Next
-                        Addr = RulCondAdrList.AddressList
-                        xRet = xRet & vbNewLine & "    <ExceptionSenderInAddressBookData" & _
-                            CStr(index) & "><![CDATA[" & _
-                            XMLEncode(Addr.Name()) & "]]></ExceptionSenderInAddressBookData" & _
-                            CStr(index) & ">"
+                                CStr(index) & "><![CDATA[" & _
+                                XMLEncode(Addr.Name()) & "]]></ExceptionSenderInAddressBookData" & _
+                                CStr(index) & ">"
+                        End If
                         xRet = xRet & vbNewLine & "  </ExceptionSenderInAddressBook>"
                     End If
                     RulCondAdrList = Nothing

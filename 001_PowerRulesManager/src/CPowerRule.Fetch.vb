@@ -4,7 +4,7 @@ Imports RichTextBoxLinks
 Imports ElnetoShared.CYSUtil
 
 Partial Public Class CPowerRule
-	Inherits Microsoft.Office.Interop.Outlook.Rule
+	Implements Microsoft.Office.Interop.Outlook.Rule
 
 	''' <summary>
 	''' FetchImportance
