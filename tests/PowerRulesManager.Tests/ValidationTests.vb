@@ -36,8 +36,9 @@ Public Class ValidationTests
                                             AddRule(rules, "Travel", "Trip", f("Receipts"))
                                             AddRule(rules, "Bills again", "Invoice", f("Receipts"))
                                         End Sub)
-        ' The rule that differs only in its exception must not keep the two copies apart.
-        Using Answering("OK", New List(Of String))
+        ' The rule that differs only in its exception must not keep the two copies apart. Should
+        ' they be missed, the "no duplicate rules" box is answered and the marks below fail.
+        Using Answerer.Clicking("OK")
             grid.RibbonButtonValidateDuplicates.PerformClick()
         End Using
         Assert.Equal({"1/1: This rule is identical to rule 4"}, Marks(grid))
